@@ -10,7 +10,7 @@ command -v xvfb-run >/dev/null || need+=(xvfb xauth)
 if [ ${#need[@]} -gt 0 ]; then
   apt-get update -q && DEBIAN_FRONTEND=noninteractive apt-get install -y -q "${need[@]}" || exit 1
 fi
-dotnet build 001_CRMExtForACT/tests -v q -nologo || exit 1
+dotnet build 001_CRMExtForACT/tests -v q -nologo && dotnet build 001_CRMExtForACT/example -v q -nologo || exit 1
 runner=~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe
 log=$(mktemp)
 xvfb-run -a mono "$runner" 001_CRMExtForACT/tests/bin/Debug/net48/CRMExtForACT.Tests.dll | tee -a "$log"

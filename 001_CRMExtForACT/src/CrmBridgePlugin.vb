@@ -435,7 +435,7 @@ Public Class CrmBridgePlugin
             Dim NewContact As Act.Framework.Contacts.Contact
             NewContact = ActApp.ActFramework.Contacts.GetMyRecord
 
-            ContList = ActApp.ActFramework.Contacts.GetSecondaryContacts(Nothing, NewContact)
+            ContList = ActApp.ActFramework.Contacts.GetSecondaryContacts(Nothing, Contact)
 
             If ContList.Count > 0 Then
                 Dim counter1 As Integer
@@ -1433,7 +1433,7 @@ Public Class CrmBridgePlugin
 
     ''' <summary>
     ''' ANCR: creates a contact through the UI manager, fills it from MiddleWareSendData.txt using
-    ''' the UNAR conversion rules on "Contact." fields, then writes its ID to TheirGUID.dat.
+    ''' the UNAR conversion rules on "Contact." fields, saves it, then writes its ID to TheirGUID.dat.
     ''' </summary>
     Public Sub AddNewContactRecord()
 
@@ -1520,6 +1520,8 @@ Public Class CrmBridgePlugin
                 End Try
             Loop
             FileClose()
+
+            ThisContact.Update()
 
             ' The ID is written last, after the field file is closed. Each field line has its own
             ' Catch, so the ID is written even when every field line failed.
@@ -3399,6 +3401,7 @@ Public Class CrmBridgePlugin
                 ExportResult = ""
                 ExportField = ""
                 ThisContact = ActApp.ApplicationState.CurrentContact
+                CurrentOpportunities = ActApp.ActFramework.Opportunities.GetOpportunities(ThisContact)
 
                 counter2 = 0
 
@@ -3448,6 +3451,9 @@ Public Class CrmBridgePlugin
                         ExportField = OneOpportunity.ProductNames
                         ExportResult = ExportResult & ExportField & Chr(9)
 
+                        ExportField = CStr(OneOpportunity.Amount)
+                        ExportResult = ExportResult & ExportField & Chr(9)
+
                         ExportField = CStr(OneOpportunity.ProductTotal)
                         ExportResult = ExportResult & ExportField & Chr(9)
 
@@ -3460,17 +3466,28 @@ Public Class CrmBridgePlugin
                         ExportField = CStr(OneOpportunity.GrossMargin)
                         ExportResult = ExportResult & ExportField & Chr(9)
 
+                        ExportField = OneOpportunity.Associates
+                        ExportResult = ExportResult & ExportField & Chr(9)
+
                         ExportField = CStr(OneOpportunity.Source)
                         ExportResult = ExportResult & ExportField & Chr(9)
 
                         ExportField = CStr(OneOpportunity.OpportunityFields(Act.Framework.Opportunities.StandardOpportunityField.User1))
                         ExportResult = ExportResult & ExportField & Chr(9)
 
+                        For counter2 = Act.Framework.Opportunities.StandardOpportunityField.User2 To Act.Framework.Opportunities.StandardOpportunityField.User8
+                            ExportResult = ExportResult & CStr(OneOpportunity.OpportunityFields(counter2)) & Chr(9)
+                        Next
+
+                        ExportField = OneOpportunity.Details
+                        ExportResult = ExportResult & ExportField & Chr(9)
+
                         PrintLine(1, ExportResult)
 
-                        For counter2 = 0 To 999
+                        For Each OneProduct In OneOpportunity.GetProducts()
 
-                            ExportResult = GuidInfo2 & Chr(9)
+                            ExportResult = GuidInfo2 & Chr(9) & OneProduct.ID.ToString & Chr(9) & OneProduct.Name & Chr(9) & OneProduct.ItemNumber & Chr(9) &
+                                CStr(OneProduct.Quantity) & Chr(9) & CStr(OneProduct.Cost) & Chr(9) & CStr(OneProduct.Price) & Chr(9) & CStr(OneProduct.DiscountPrice) & Chr(9) & CStr(OneProduct.Discount) & Chr(9)
 
                             Try
                                 PrintLine(2, ExportResult)
@@ -3501,8 +3518,7 @@ Public Class CrmBridgePlugin
 
     End Sub
     ''' <summary>
-    ''' EXCC: writes the current contact's ID to TheirGUID.DAT, the file other commands read as
-    ''' TheirGUID.dat.
+    ''' EXCC: writes the current contact's ID to TheirGUID.dat, the file other commands read.
     ''' </summary>
     Public Sub ExportCurrentContactID()
 
@@ -3525,7 +3541,7 @@ Public Class CrmBridgePlugin
             CF3 = ThisContact.ID.ToString()
 
             FileClose()
-            FileOpen(1, JFP & "TheirGUID.DAT", OpenMode.Output)
+            FileOpen(1, JFP & "TheirGUID.dat", OpenMode.Output)
             PrintLine(1, CF3)
 
             FileClose()

@@ -103,7 +103,8 @@ Namespace Act.Framework.Opportunities
             Return If(Record.Attribute(name)?.Value, "")
         End Function
 
-        Private Function DateOf(ByVal name As String) As Date?
+        ''' <summary>The date, or Nothing where none is set.</summary>
+        Private Function DateOf(ByVal name As String) As Object
             If Text(name) = "" Then Return Nothing
             Return Date.Parse(Text(name), CultureInfo.InvariantCulture)
         End Function
@@ -133,32 +134,42 @@ Namespace Act.Framework.Opportunities
                 Return Text("source")
             End Get
         End Property
+        Public ReadOnly Property Associates As String
+            Get
+                Return Text("associates")
+            End Get
+        End Property
+        Public ReadOnly Property Details As String
+            Get
+                Return Text("details")
+            End Get
+        End Property
         Public ReadOnly Property Stage As OpportunityStage
             Get
                 Return New OpportunityStage(Text("stage"), Text("process"))
             End Get
         End Property
-        Public ReadOnly Property CreateDate As Date?
+        Public ReadOnly Property CreateDate As Object
             Get
                 Return DateOf("created")
             End Get
         End Property
-        Public ReadOnly Property OpenDate As Date?
+        Public ReadOnly Property OpenDate As Object
             Get
                 Return DateOf("opened")
             End Get
         End Property
-        Public ReadOnly Property EditDate As Date?
+        Public ReadOnly Property EditDate As Object
             Get
                 Return DateOf("edited")
             End Get
         End Property
-        Public ReadOnly Property EstimatedCloseDate As Date?
+        Public ReadOnly Property EstimatedCloseDate As Object
             Get
                 Return DateOf("estimatedclose")
             End Get
         End Property
-        Public ReadOnly Property ActualCloseDate As Date?
+        Public ReadOnly Property ActualCloseDate As Object
             Get
                 Return DateOf("actualclose")
             End Get
@@ -167,7 +178,7 @@ Namespace Act.Framework.Opportunities
         ''' <summary>Days from opening to the actual close, or to today while it is open.</summary>
         Public ReadOnly Property DaysOpen As Integer
             Get
-                Return (If(ActualCloseDate, Date.Today) - OpenDate.Value).Days
+                Return (If(ActualCloseDate Is Nothing, Date.Today, CDate(ActualCloseDate)) - CDate(OpenDate)).Days
             End Get
         End Property
 
@@ -199,6 +210,13 @@ Namespace Act.Framework.Opportunities
             End Get
         End Property
 
+        ''' <summary>The amount the opportunity is worth: its products' total.</summary>
+        Public ReadOnly Property Amount As Decimal
+            Get
+                Return ProductTotal
+            End Get
+        End Property
+
         Public ReadOnly Property WeightedTotal As Decimal
             Get
                 Return ProductTotal * Probability / 100
@@ -222,6 +240,13 @@ Namespace Act.Framework.Opportunities
         Friend Sub New(ByVal framework As ActFramework)
             Me.Framework = framework
         End Sub
+
+        ''' <summary>The opportunities of the given contact.</summary>
+        Public Function GetOpportunities(ByVal contact As Contact) As OpportunityList
+            Dim list As New OpportunityList
+            list.AddRange(Framework.Database.Records("opportunity").Where(Function(e) e.@contact = contact.ID.ToString()).Select(Function(e) New Opportunity(e)))
+            Return list
+        End Function
     End Class
 
 End Namespace
