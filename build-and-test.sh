@@ -10,7 +10,9 @@ command -v xvfb-run >/dev/null || need+=(xvfb xauth)
 if [ ${#need[@]} -gt 0 ]; then
   apt-get update -q && DEBIAN_FRONTEND=noninteractive apt-get install -y -q "${need[@]}" || exit 1
 fi
-dotnet build 001_CRMExtForACT/tests -v q -nologo && dotnet build 001_CRMExtForACT/example -v q -nologo || exit 1
+for project in 001_CRMExtForACT/tests 001_CRMExtForACT/example 002_PluginSearchDatev/src; do
+  dotnet build "$project" -v q -nologo || exit 1
+done
 runner=~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe
 log=$(mktemp)
 xvfb-run -a mono "$runner" 001_CRMExtForACT/tests/bin/Debug/net48/CRMExtForACT.Tests.dll | tee -a "$log"

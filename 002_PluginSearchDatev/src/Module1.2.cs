@@ -1203,7 +1203,7 @@ internal partial class Module1
     /// Placement form: returns _Where unchanged without allocating, so the value is built in
     /// storage the caller already owns.
     /// </summary>
-    internal static unsafe void* @new(uint size, void* _Where, j.__clr_placement_new_t tag)
+    internal static unsafe void* @new(uint size, void* _Where, j.__clr_placement_new_t tag = default)
     {
         void* result = _Where;
         return result;

@@ -464,10 +464,11 @@ internal unsafe partial class Module1 {
     }
     
     /// <summary>
-    /// Returns a pointer to the 16 bytes at offset 88, right after the input buffer. The pointer is
-    /// only usable while md5 is alive.
+    /// Finishes the hash of what was given so far into the 16 bytes at offset 88, right after the
+    /// input buffer, and returns a pointer to them. The pointer is only usable while md5 is alive.
     /// </summary>
     internal static unsafe byte* Md5GetDigest(Cmd5* md5) {
+        Md5Final(md5);
         byte* result = ((byte*)md5 + 88);
         return result;
     }
