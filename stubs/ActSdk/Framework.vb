@@ -29,6 +29,11 @@ Namespace Act.Framework.Database
         Friend Function Find(ByVal kind As String, ByVal id As Guid) As XElement
             Return Records(kind).FirstOrDefault(Function(e) New Guid(e.@id) = id)
         End Function
+
+        ''' <summary>The records of the listed IDs, in order; an ID that matches none is skipped.</summary>
+        Friend Function ByIDs(ByVal kind As String, ByVal ids() As Guid) As IEnumerable(Of XElement)
+            Return ids.Select(Function(id) Find(kind, id)).Where(Function(e) e IsNot Nothing)
+        End Function
     End Class
 
     Public Class DatabaseLockInformation

@@ -35,20 +35,18 @@ Namespace Act.Framework.Companies
             Me.Framework = framework
         End Sub
 
-        ''' <summary>The companies of the listed IDs, in order; an ID that matches none is skipped.</summary>
-        Public Function GetCompaniesByID(ByVal sort As Object, ByVal ids() As Guid) As CompanyList
+        Private Function Wrap(ByVal records As IEnumerable(Of XElement)) As CompanyList
             Dim list As New CompanyList
-            For Each id In ids
-                Dim e = Framework.Database.Find("company", id)
-                If e IsNot Nothing Then list.Add(New Company(Framework, e))
-            Next
+            list.AddRange(records.Select(Function(e) New Company(Framework, e)))
             Return list
         End Function
 
+        Public Function GetCompaniesByID(ByVal sort As Object, ByVal ids() As Guid) As CompanyList
+            Return Wrap(Framework.Database.ByIDs("company", ids))
+        End Function
+
         Public Function GetCompanies(ByVal sort As Object) As CompanyList
-            Dim list As New CompanyList
-            list.AddRange(Framework.Database.Records("company").Select(Function(e) New Company(Framework, e)))
-            Return list
+            Return Wrap(Framework.Database.Records("company"))
         End Function
 
         Public Function GetCompanyFieldDescriptor(ByVal column As String) As CompanyFieldDescriptor
@@ -138,9 +136,8 @@ Namespace Act.Framework.Contacts
             Return list
         End Function
 
-        ''' <summary>The contacts of the listed IDs, in order; an ID that matches none is skipped.</summary>
         Public Function GetContactsByID(ByVal sort As Object, ByVal ids() As Guid) As ContactList
-            Return Wrap(ids.Select(Function(id) Framework.Database.Find("contact", id)).Where(Function(e) e IsNot Nothing))
+            Return Wrap(Framework.Database.ByIDs("contact", ids))
         End Function
 
         Public Function GetSecondaryContacts(ByVal sort As Object, ByVal contact As Contact) As ContactList
@@ -227,19 +224,18 @@ Namespace Act.Framework.Groups
             Me.Framework = framework
         End Sub
 
-        Public Function GetGroupsByID(ByVal sort As Object, ByVal ids() As Guid) As GroupList
+        Private Function Wrap(ByVal records As IEnumerable(Of XElement)) As GroupList
             Dim list As New GroupList
-            For Each id In ids
-                Dim e = Framework.Database.Find("group", id)
-                If e IsNot Nothing Then list.Add(New Group(Framework, e))
-            Next
+            list.AddRange(records.Select(Function(e) New Group(Framework, e)))
             Return list
         End Function
 
+        Public Function GetGroupsByID(ByVal sort As Object, ByVal ids() As Guid) As GroupList
+            Return Wrap(Framework.Database.ByIDs("group", ids))
+        End Function
+
         Public Function GetGroups(ByVal sort As Object) As GroupList
-            Dim list As New GroupList
-            list.AddRange(Framework.Database.Records("group").Select(Function(e) New Group(Framework, e)))
-            Return list
+            Return Wrap(Framework.Database.Records("group"))
         End Function
 
         Public Function CreateGroup() As Group
