@@ -41,18 +41,16 @@ Namespace Act.Framework.SupplementalFiles
     End Enum
 
     Public Class Attachment
-        Friend ReadOnly Name As String
         Friend ReadOnly Path As String
 
-        Friend Sub New(ByVal name As String, ByVal path As String)
-            Me.Name = name
+        Friend Sub New(ByVal path As String)
             Me.Path = path
         End Sub
     End Class
 
     Public Class SupplementalFileManager
         Public Function CreateAttachment(ByVal mate As AttachmentMate, ByVal name As String, ByVal path As String, ByVal copy As Boolean) As Attachment
-            Return New Attachment(name, path)
+            Return New Attachment(path)
         End Function
     End Class
 

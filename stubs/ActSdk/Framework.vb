@@ -79,7 +79,7 @@ Namespace Act.Framework
 
         ''' <summary>A field by "Entity.Display name" (any case); an unknown name throws.</summary>
         Friend Function Descriptor(ByVal entity As String, ByVal name As String) As FieldDescriptor
-            Dim d = Descriptors.FirstOrDefault(Function(x) String.Equals(entity & "." & x.DisplayName, name, StringComparison.OrdinalIgnoreCase))
+            Dim d = Descriptors.FirstOrDefault(Function(x) String.Equals(entity, x.Entity, StringComparison.OrdinalIgnoreCase) AndAlso String.Equals(entity & "." & x.DisplayName, name, StringComparison.OrdinalIgnoreCase))
             If d Is Nothing Then Throw New ArgumentException("No such field: " & name)
             Return d
         End Function
