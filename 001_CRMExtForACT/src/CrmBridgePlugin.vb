@@ -1863,8 +1863,6 @@ Public Class CrmBridgePlugin
             'End of Action:
             ActivityEndDateTime = MyRightNow.AddMinutes(15)
 
-            MyRightNow = CDate("8/12/2008 5:15:07 PM")
-
             FileOpen(1, JFP & "AddActivity.txt", OpenMode.Input)
             Do While Not EOF(1)
 

@@ -45,4 +45,15 @@ Public Class MendedJobTests
                      Assert.Equal(row(0) & vbTab & "f0000000-0000-0000-0000-000000000001" & vbTab & "Spanner set" & vbTab & "SP-10" & vbTab & "10" & vbTab & "12" & vbTab & "20" & vbTab & "18" & vbTab & "10" & vbTab, products(1))
                  End Sub)
     End Sub
+
+    <Fact>
+    Public Sub AANC_WithoutStart_StartsNowAndEndsMinutesLater()
+        Host.Run(Sub(h)
+                     Dim before = Date.Now.AddSeconds(-1)
+                     h.Command("AANC", "TheirGUID.dat", Host.Bob, "AddActivity.txt", "ACTIVITYTYPE=2|MINUTES=30|REGARDING=Call back today")
+                     Dim a = h.Records("activity").Single(), start = Date.Parse(a.@start)
+                     Assert.InRange(start, before, Date.Now)
+                     Assert.Equal(start.AddMinutes(30), Date.Parse(a.@end))
+                 End Sub)
+    End Sub
 End Class
