@@ -63,7 +63,7 @@ int crt__vsnwprintf(wchar *buf, unsigned count, const wchar *fmt, const uint8_t 
 #define PUT(c) do { if (n < count) buf[n] = (c); else over = 1; n++; } while (0)
     for (; *fmt; fmt++) {
         if (*fmt != '%') { PUT(*fmt); continue; }
-        int left = 0, zero = 0, width = 0;
+        int left = 0, zero = 0, width = 0, neg = 0;
         for (fmt++; *fmt == '-' || *fmt == '0'; fmt++) *fmt == '-' ? (left = 1) : (zero = 1);
         for (; *fmt >= '0' && *fmt <= '9'; fmt++) width = width * 10 + (*fmt - '0');
         if (*fmt == 'l' || *fmt == 'h' || *fmt == 'w') fmt++;
@@ -79,7 +79,7 @@ int crt__vsnwprintf(wchar *buf, unsigned count, const wchar *fmt, const uint8_t 
             tmp[0] = '%'; len = 1;
         } else {
             uint32_t v = *(uint32_t *)args, base = (*fmt == 'x' || *fmt == 'X') ? 16 : 10;
-            int neg = (*fmt == 'd' || *fmt == 'i') && (int32_t)v < 0;
+            neg = (*fmt == 'd' || *fmt == 'i') && (int32_t)v < 0;
             char digits[12];
             int k = 0;
             args += 4;
@@ -88,6 +88,7 @@ int crt__vsnwprintf(wchar *buf, unsigned count, const wchar *fmt, const uint8_t 
             if (neg) tmp[len++] = '-';
             while (k) tmp[len++] = digits[--k];
         }
+        if (neg && zero && !left) { PUT('-'); text++; len--; width--; } /* zeros go after the sign */
         for (int pad = width - (int)len; !left && pad > 0; pad--) PUT(zero ? '0' : ' ');
         for (unsigned i = 0; i < len; i++) PUT(text[i]);
         for (int pad = width - (int)len; left && pad > 0; pad--) PUT(' ');
