@@ -443,8 +443,7 @@ internal partial class Module1
 
     /// <summary>
     /// Zeroes the colours and the brush slots at 72 to 100 without freeing the brushes. Calling it
-    /// on live brushes leaks them, so go through ReleaseColors. Offsets 20 and 24 are not cleared
-    /// here.
+    /// on live brushes leaks them, so go through ReleaseColors.
     /// </summary>
     internal static unsafe void ResetColors(CHimDlgColors* a)
     {
@@ -452,6 +451,8 @@ internal partial class Module1
         *(int*)((nint)a + 8) = 0;
         *(int*)((nint)a + 12) = 0;
         *(int*)((nint)a + 16) = 0;
+        *(int*)((nint)a + 20) = 0;
+        *(int*)((nint)a + 24) = 0;
         *(int*)((nint)a + 28) = 0;
         *(int*)((nint)a + 32) = 0;
         *(int*)((nint)a + 36) = 0;
