@@ -805,7 +805,7 @@ Public Class CrmBridgePlugin
 
     ''' <summary>
     ''' EFCC: writes one row for the current contact to ContactExport.txt. There is no Try here, so
-    ''' a missing or overlong field list throws out to T1_Tick.
+    ''' a missing or overlong field list throws out to T1_Tick, which answers DONE.
     ''' </summary>
     Public Sub ExportFieldsCurrentContact()
 
@@ -3769,162 +3769,170 @@ Public Class CrmBridgePlugin
         ' the DONE write below.
         Working = True
 
-        Select Case fsbcFlag
+        ' A command that throws is answered DONE like any other, so Working is cleared and
+        ' polling goes on.
+        Try
 
-            Case "RMEM"
+            Select Case fsbcFlag
 
-                RemoveMembersFromAGroup()
+                Case "RMEM"
 
-            Case "AC2G"
+                    RemoveMembersFromAGroup()
 
-                AddContactToGroup()
+                Case "AC2G"
 
+                    AddContactToGroup()
 
-            Case "RGFL"
 
-                RebuildGroupFromList()
+                Case "RGFL"
 
-            Case "ANGN"
+                    RebuildGroupFromList()
 
-                AddNewGroupName()
+                Case "ANGN"
 
-            Case "GMEM"
+                    AddNewGroupName()
 
-                GetMembers()
+                Case "GMEM"
 
-            Case "GRPS"
+                    GetMembers()
 
-                GetGroups()
+                Case "GRPS"
 
-            Case "GOCS"
+                    GetGroups()
 
-                GetOLDEDBConnectionString()
+                Case "GOCS"
 
-            Case "SCNC"
+                    GetOLDEDBConnectionString()
 
-                SecondaryContactsForNominatedContact()
+                Case "SCNC"
 
-            Case "MYID"
+                    SecondaryContactsForNominatedContact()
 
-                GetMyID()
+                Case "MYID"
 
-            Case "APOP"
+                    GetMyID()
 
-                PopNominatedAccount()
+                Case "APOP"
 
-            Case "EXAA"
+                    PopNominatedAccount()
 
-                ExportAllAccounts()
+                Case "EXAA"
 
-            Case "EFCL"
+                    ExportAllAccounts()
 
-                ExportFieldsContactLookup()
+                Case "EFCL"
 
-            Case "EFCC"
+                    ExportFieldsContactLookup()
 
-                ExportFieldsCurrentContact()
+                Case "EFCC"
 
-            Case "EFNC"
+                    ExportFieldsCurrentContact()
 
-                ExportFieldsNominatedContact()
+                Case "EFNC"
 
-            Case "EFNA"
+                    ExportFieldsNominatedContact()
 
-                ExportFieldsNominatedAccount()
+                Case "EFNA"
 
-            Case "CPAD"
+                    ExportFieldsNominatedAccount()
 
-                GetCurrentACTPadFile()
+                Case "CPAD"
 
-            Case "ASCC"
+                    GetCurrentACTPadFile()
 
-                AddSecondaryContactToCurrentContact()
+                Case "ASCC"
 
-            Case "ASNC"
+                    AddSecondaryContactToCurrentContact()
 
-                AddSecondaryContactToNominatedContact()
+                Case "ASNC"
 
-            Case "UNSR"
+                    AddSecondaryContactToNominatedContact()
 
-                UpdateNominatedSecondaryContactRecord()
+                Case "UNSR"
 
-            Case "UNAR"
+                    UpdateNominatedSecondaryContactRecord()
 
-                UpdateNominatedAccountRecord()
+                Case "UNAR"
 
-            Case "LC2A"
+                    UpdateNominatedAccountRecord()
 
-                LinkContact2Account()
+                Case "LC2A"
 
-            Case "SLCA"
+                    LinkContact2Account()
 
-                StaticLinkContact2Account()
+                Case "SLCA"
 
-            Case "UNCR"
+                    StaticLinkContact2Account()
 
-                UpdateNominatedContactRecord()
+                Case "UNCR"
 
-            Case "EAFN"
+                    UpdateNominatedContactRecord()
 
-                ExportAccountFieldNames()
+                Case "EAFN"
 
-            Case "ESFN"
+                    ExportAccountFieldNames()
 
-                ExportSecondaryContactFieldNames()
+                Case "ESFN"
 
-            Case "ECFN"
+                    ExportSecondaryContactFieldNames()
 
-                ExportContactFieldNames()
+                Case "ECFN"
 
-            Case "NOTE"
+                    ExportContactFieldNames()
 
-                AddNoteToNominatedContact()
+                Case "NOTE"
 
-            Case "EXCA"
+                    AddNoteToNominatedContact()
 
-                ExportCurrentAccountID()
+                Case "EXCA"
 
-            Case "AHNC"
+                    ExportCurrentAccountID()
 
-                AddHistoryToNominatedContact()
+                Case "AHNC"
 
-            Case "AANC"
+                    AddHistoryToNominatedContact()
 
-                AddActivityNominatedContact()
+                Case "AANC"
 
-            Case "GSCL"
+                    AddActivityNominatedContact()
 
-                GetSecondaryContacts()
+                Case "GSCL"
 
-            Case "EXCC"
+                    GetSecondaryContacts()
 
-                ExportCurrentContactID()
+                Case "EXCC"
 
-            Case "CCLU"
+                    ExportCurrentContactID()
 
-                CreateCurrentLookUp()
+                Case "CCLU"
 
-            Case "LOAD"
+                    CreateCurrentLookUp()
 
-                LoadCurrentLookUp()
+                Case "LOAD"
 
-            Case "SAVE"
+                    LoadCurrentLookUp()
 
-                SaveCurrentLookup()
+                Case "SAVE"
 
-            Case "CPOP"
+                    SaveCurrentLookup()
 
-                PopNominatedContact()
+                Case "CPOP"
 
-            Case "ANCR"
+                    PopNominatedContact()
 
-                AddNewContactRecord()
+                Case "ANCR"
 
-            Case "ANAR"
+                    AddNewContactRecord()
 
-                AddNewAccountRecord()
+                Case "ANAR"
 
-        End Select
+                    AddNewAccountRecord()
+
+            End Select
+
+        Catch ex As Exception
+
+        End Try
 
         FSBC = "DONE"
 

@@ -25,6 +25,7 @@ Public Class ExportTests
     <Fact>
     Public Sub EFCC_ExportsTheCurrentContact()
         Host.Run(Sub(h)
+                     h.Command("EFCC")
                      h.Command("EFCC", "ExportTheseContactFields.txt", Fields)
                      Assert.Equal(Host.Alice & vbTab & "Alice Moss" & vbTab & "0161 555 0101" & vbTab & vbTab, h.Output("ContactExport.txt")(1))
                  End Sub)

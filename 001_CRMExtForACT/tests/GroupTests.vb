@@ -17,6 +17,7 @@ Public Class GroupTests
     <Fact>
     Public Sub AC2G_AddsTheContact()
         Host.Run(Sub(h)
+                     h.Command("AC2G", "AddGroupMember.dat", Host.Suppliers & "|not-an-id")
                      h.Command("AC2G", "AddGroupMember.dat", Host.Suppliers & "|" & Host.Alice)
                      Assert.Equal({Host.Alice}, Members(h, Host.Suppliers))
                  End Sub)
