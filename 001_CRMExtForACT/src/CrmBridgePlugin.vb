@@ -19,6 +19,7 @@ Public Class CrmBridgePlugin
     Implements IPlugin
 
     Dim ActApp As ActApplication
+    Dim T1 As System.Windows.Forms.Timer
 
 
     ''' <summary>
@@ -57,7 +58,6 @@ Public Class CrmBridgePlugin
         AddHandler ActApp.ActFramework.Database.BeforeDatabaseLock, AddressOf ActApp_BeforeDatabaseLock
 
         Dim fsbcFlag As String
-        Dim T1 As System.Windows.Forms.Timer
 
         ' MkDir throws when the folder already exists, and that case is ignored. A folder that
         ' really cannot be made shows up as a failure of the FileOpen below.
@@ -106,9 +106,9 @@ Public Class CrmBridgePlugin
     End Sub
 
     ''' <summary>
-    ''' Runs only while Waiting is set. It clears Waiting, pauses, then writes 2 into the first byte
+    ''' Signals only while Waiting is set: it clears Waiting, pauses, then writes 2 into the first byte
     ''' of JobControl.txt three times with pauses between. The Catch keeps file errors from
-    ''' propagating into logoff.
+    ''' propagating into logoff. Polling then stops until the next logon.
     ''' </summary>
     Private Sub ActApp_BeforeLogoff(ByVal Sender As Object, ByVal e As System.EventArgs)
 
@@ -167,6 +167,10 @@ Public Class CrmBridgePlugin
             End Try
 
         End If
+
+        ' Polling and the lock handler end with the session; the next AfterLogon starts them anew.
+        T1?.Dispose()
+        RemoveHandler ActApp.ActFramework.Database.BeforeDatabaseLock, AddressOf ActApp_BeforeDatabaseLock
 
     End Sub
 
