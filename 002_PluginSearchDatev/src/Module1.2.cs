@@ -59,9 +59,10 @@ internal partial class Module1
     internal static unsafe void SelectSearchResult(CHimCallStruct* callStruct, HWND__* window, uint index)
     {
         *(int*)((nint)callStruct + 32) = (int)index;
-        // The index is stored before hda runs, so hda sees the new selection at offset 32. The
-        // index is not range-checked here; GetSearchResult later maps 4 or more to slot 0.
-        Module1.hda(callStruct, window, 32u);
+        // The index is stored before NotifyFieldChanged runs, so NotifyFieldChanged sees the new
+        // selection at offset 32. The index is not range-checked here; GetSearchResult later maps 4
+        // or more to slot 0.
+        Module1.NotifyFieldChanged(callStruct, window, 32u);
     }
 
     /// <summary>
@@ -259,8 +260,8 @@ internal partial class Module1
                     *(int*)((nint)a + 68) = (int)nearestColor21;
                     uint nearestColor22 = Module1.GetNearestColor(windowDC, text);
                     *(int*)((nint)a + 64) = (int)nearestColor22;
-                    // hdm is called only after every colour slot is filled.
-                    Module1.hdm(a);
+                    // CreateBrushes is called only after every colour slot is filled.
+                    Module1.CreateBrushes(a);
                     break;
                 }
             case 1u:
@@ -303,7 +304,7 @@ internal partial class Module1
                     *(int*)((nint)a + 68) = (int)nearestColor38;
                     uint nearestColor39 = Module1.GetNearestColor(windowDC, text);
                     *(int*)((nint)a + 64) = (int)nearestColor39;
-                    Module1.hdm(a);
+                    Module1.CreateBrushes(a);
                     break;
                 }
             case 2u:
@@ -346,7 +347,7 @@ internal partial class Module1
                     *(int*)((nint)a + 68) = (int)nearestColor55;
                     uint nearestColor56 = Module1.GetNearestColor(windowDC, text);
                     *(int*)((nint)a + 64) = (int)nearestColor56;
-                    Module1.hdm(a);
+                    Module1.CreateBrushes(a);
                     break;
                 }
             case 3u:
@@ -389,7 +390,7 @@ internal partial class Module1
                     *(int*)((nint)a + 68) = (int)nearestColor72;
                     uint nearestColor73 = Module1.GetNearestColor(windowDC, text);
                     *(int*)((nint)a + 64) = (int)nearestColor73;
-                    Module1.hdm(a);
+                    Module1.CreateBrushes(a);
                     break;
                 }
             case 4u:
@@ -432,7 +433,7 @@ internal partial class Module1
                     *(int*)((nint)a + 68) = (int)nearestColor89;
                     uint nearestColor90 = Module1.GetNearestColor(windowDC, text);
                     *(int*)((nint)a + 64) = (int)nearestColor90;
-                    Module1.hdm(a);
+                    Module1.CreateBrushes(a);
                     break;
                 }
         }
@@ -866,7 +867,7 @@ internal partial class Module1
     internal static unsafe std.id* InitializeIterator(std.id* iterator, uint* _Parg, std._Container_base0* _Pvector)
     {
         *(uint**)iterator = _Parg;
-        gqw((std._Iterator_base0*)iterator, (void*)_Pvector);
+        AdoptIterator((std._Iterator_base0*)iterator, (void*)_Pvector);
         return iterator;
     }
 
@@ -894,7 +895,7 @@ internal partial class Module1
 
     /// <summary>
     /// When the end (offset 4) differs from the capacity end (offset 8), the value is written in
-    /// place. Otherwise hfr gets the end position.
+    /// place. Otherwise VectorEmplaceReallocate gets the end position.
     /// </summary>
     internal static unsafe uint* VectorEmplaceBack(std.ie* vector, uint* value)
     {
@@ -909,7 +910,7 @@ internal partial class Module1
         {
             uint* forwarded = Module1.ForwardValue(value);
             uint* position = *ptr2;
-            result = Module1.hfr(vector, position, forwarded);
+            result = Module1.VectorEmplaceReallocate(vector, position, forwarded);
         }
         return result;
     }
@@ -988,7 +989,7 @@ internal partial class Module1
         uint** ptr2 = (uint**)ptr;
         uint** ptr3 = (uint**)((nint)ptr + 4);
         uint** ptr4 = (uint**)((nint)ptr + 8);
-        giz((std._Container_base0*)ptr);
+        OrphanAllIterators((std._Container_base0*)ptr);
         if (*ptr2 != null)
         {
             Module1.DestroyRange(*ptr2, *ptr3, allocator);
@@ -1003,13 +1004,13 @@ internal partial class Module1
 
     /// <summary>
     /// Grows by half: a capacity of 10 becomes 15, or _Newsize if that is larger. The check num
-    /// &gt; num2 - num/2 stops the growth from going over the maximum hfz returns, and the maximum
-    /// is used instead.
+    /// &gt; num2 - num/2 stops the growth from going over the maximum VectorMaxSize returns, and the
+    /// maximum is used instead.
     /// </summary>
     internal static unsafe uint VectorCalculateGrowth(std.ie* vector, uint _Newsize)
     {
         uint num = Module1.VectorCapacity(vector);
-        uint num2 = Module1.hfz(vector);
+        uint num2 = Module1.VectorMaxSize(vector);
         uint result;
         if (num > num2 - num / 2u)
         {
@@ -1032,7 +1033,7 @@ internal partial class Module1
 
     internal static unsafe void DeallocateElements(std.ih* allocator, uint* _Ptr, uint _Count)
     {
-        gjc((void*)_Ptr, _Count * 4u);
+        Deallocate((void*)_Ptr, _Count * 4u);
     }
 
     internal static unsafe std.ih* AllocatorFromPair(std.ii* pair)
@@ -1142,7 +1143,7 @@ internal partial class Module1
 
     internal static unsafe uint* AllocateElements(std.ih* allocator, uint _Count)
     {
-        uint* result = (uint*)ghw(gqj(_Count));
+        uint* result = (uint*)Allocate(GetAllocationSize(_Count));
         return result;
     }
 
@@ -1183,7 +1184,7 @@ internal partial class Module1
     /// </summary>
     internal static unsafe CCommonContactElement* GetContactById(CContactList* contactList, uint _dwID)
     {
-        uint num = Module1.hlh((std.ik*)((nint)contactList + 4));
+        uint num = Module1.ContactVectorSize((std.ik*)((nint)contactList + 4));
         CCommonContactElement* result;
         if (_dwID >= num)
         {
@@ -1191,7 +1192,7 @@ internal partial class Module1
         }
         else
         {
-            result = Module1.hle((std.ik*)((nint)contactList + 4), _dwID);
+            result = Module1.ContactVectorAt((std.ik*)((nint)contactList + 4), _dwID);
         }
         return result;
     }

@@ -57,9 +57,9 @@ internal unsafe partial class Module1
     [DllImport("msvcrt.dll", CallingConvention = CallingConvention.Cdecl)] internal static extern int _vsnwprintf(char* buffer, uint count, char* format, sbyte* argptr);
     [DllImport("msvcp140.dll", CallingConvention = CallingConvention.Cdecl)] internal static extern void* __std_find_trivial_4(void* first, void* last, uint val);
 
-    /// <summary>A wide string the plug-in sets; ra holds its length once InitStaticLength has run.</summary>
-    internal static char* re = (char*)Marshal.StringToHGlobalUni("");
-    internal static uint ra;
+    /// <summary>A wide string the plug-in sets; staticLength holds its length once InitStaticLength has run.</summary>
+    internal static char* staticText = (char*)Marshal.StringToHGlobalUni("");
+    internal static uint staticLength;
 
     private static readonly byte[] Md5Shifts = { 7, 12, 17, 22, 5, 9, 14, 20, 4, 11, 16, 23, 6, 10, 15, 21 };
 
@@ -67,7 +67,7 @@ internal unsafe partial class Module1
     /// The MD5 transform of one 64-byte block: four rounds of sixteen steps over the block's words,
     /// with the constants floor(|sin(i + 1)| * 2^32), added into the state at 0..15.
     /// </summary>
-    internal static void geb(Cmd5* md5, byte* block)
+    internal static void Md5Transform(Cmd5* md5, byte* block)
     {
         uint* x = stackalloc uint[16];
         uint* v = stackalloc uint[4];
@@ -116,7 +116,7 @@ internal unsafe partial class Module1
     /// GetHighlightBrush (92) the colour at 20, the brush at 96 the alternate colour (56), and
     /// GetStatusBrush (100) the colour at 32.
     /// </summary>
-    internal static void hdm(CHimDlgColors* a)
+    internal static void CreateBrushes(CHimDlgColors* a)
     {
         int* colourOf = stackalloc int[] { 4, 24, 28, 60, 40, 20, 56, 32 };
         for (int i = 0; i < 8; i++)
@@ -129,7 +129,7 @@ internal unsafe partial class Module1
     /// Tells the window that the call struct's field at the offset changed: WM_USER (1024) with
     /// the offset and the struct.
     /// </summary>
-    internal static void hda(CHimCallStruct* callStruct, HWND__* window, uint offset)
+    internal static void NotifyFieldChanged(CHimCallStruct* callStruct, HWND__* window, uint offset)
     {
         SendMessage(window, 1024u, offset, (int)callStruct);
     }
@@ -139,7 +139,7 @@ internal unsafe partial class Module1
     /// elements before and after position copied around the new one, then VectorChangeArray.
     /// Returns the new element.
     /// </summary>
-    internal static uint* hfr(std.ie* vector, uint* position, uint* value)
+    internal static uint* VectorEmplaceReallocate(std.ie* vector, uint* position, uint* value)
     {
         uint* first = *(uint**)vector, last = *(uint**)((byte*)vector + 4);
         uint size = (uint)(last - first), at = (uint)(position - first);
@@ -152,53 +152,53 @@ internal unsafe partial class Module1
         return block + at;
     }
 
-    internal static uint hfz(std.ie* vector)
+    internal static uint VectorMaxSize(std.ie* vector)
     {
         return AllocatorMaxSize(VectorAllocatorConst(vector));
     }
 
     /// <summary>The bytes for count elements; more than AllocatorMaxSize is refused.</summary>
-    internal static uint gqj(uint count)
+    internal static uint GetAllocationSize(uint count)
     {
         if (count > AllocatorMaxSize(null)) throw new OutOfMemoryException("vector too long");
         return count * 4u;
     }
 
-    /// <summary>Allocates bytes; none gives null. gjc frees what it gave.</summary>
-    internal static void* ghw(uint bytes)
+    /// <summary>Allocates bytes; none gives null. Deallocate frees what it gave.</summary>
+    internal static void* Allocate(uint bytes)
     {
         return bytes == 0u ? null : (void*)Marshal.AllocHGlobal((int)bytes);
     }
 
-    internal static void gjc(void* memory, uint bytes)
+    internal static void Deallocate(void* memory, uint bytes)
     {
         Marshal.FreeHGlobal((IntPtr)memory);
     }
 
     /// <summary>Adopting an iterator: an _Iterator_base0 keeps no link to its container.</summary>
-    internal static void gqw(std._Iterator_base0* iterator, void* container)
+    internal static void AdoptIterator(std._Iterator_base0* iterator, void* container)
     {
     }
 
     /// <summary>Orphaning a container's iterators: a _Container_base0 keeps no list of them.</summary>
-    internal static void giz(std._Container_base0* container)
+    internal static void OrphanAllIterators(std._Container_base0* container)
     {
     }
 
     /// <summary>The number of contacts in the vector.</summary>
-    internal static uint hlh(std.ik* contacts)
+    internal static uint ContactVectorSize(std.ik* contacts)
     {
         return (uint)(*(CCommonContactElement**)((byte*)contacts + 4) - *(CCommonContactElement**)contacts);
     }
 
     /// <summary>The address of the contact at index.</summary>
-    internal static CCommonContactElement* hle(std.ik* contacts, uint index)
+    internal static CCommonContactElement* ContactVectorAt(std.ik* contacts, uint index)
     {
         return *(CCommonContactElement**)contacts + index;
     }
 
     /// <summary>The first place where subText stands in text, or null; an empty subText gives text.</summary>
-    internal static char* hrm(char* text, char* subText)
+    internal static char* FindSubstring(char* text, char* subText)
     {
         for (; ; text++)
         {
@@ -210,7 +210,7 @@ internal unsafe partial class Module1
     }
 
     /// <summary>Saves the window's rectangle as a binary value named after name and its control id.</summary>
-    internal static void gfm(CRegTool* regTool, HWND__* hWnd, char* name)
+    internal static void SaveWindowPlace(CRegTool* regTool, HWND__* hWnd, char* name)
     {
         tagRECT rect;
         GetWindowRect(hWnd, &rect);
@@ -220,8 +220,8 @@ internal unsafe partial class Module1
         }
     }
 
-    /// <summary>Moves the window to the rectangle gfm saved; 0 when none was saved, else 1.</summary>
-    internal static int gfn(CRegTool* regTool, HWND__* hWnd, char* name)
+    /// <summary>Moves the window to the rectangle SaveWindowPlace saved; 0 when none was saved, else 1.</summary>
+    internal static int RestoreWindowPlace(CRegTool* regTool, HWND__* hWnd, char* name)
     {
         int* rect = stackalloc int[4];
         uint size = 16u, type;

@@ -296,11 +296,11 @@ internal unsafe partial class Module1 {
         // buffer.
         if ((nInputLen >= AA)) {
             memcpy(((byte*)md5 + 24 + BB), chInput, AA);
-            geb(md5, ((byte*)md5 + 24));
+            Md5Transform(md5, ((byte*)md5 + 24));
             // I + 63 < nInputLen holds only while a full 64-byte block remains at I.
             for (I = AA; ((I + 63) 
                         < nInputLen); I = (I + 64)) {
-                geb(md5, (chInput + I));
+                Md5Transform(md5, (chInput + I));
             }
             BB = 0;
         }
@@ -576,25 +576,26 @@ internal unsafe partial class Module1 {
     /// GetWindow 5 (GW_CHILD) and 2 (GW_HWNDNEXT) visit direct children only, not grandchildren.
     /// </summary>
     internal static unsafe void RegTool_SaveWindows(CRegTool* regTool, HWND__* hWnd, char* pszName, int _bSubWindow) {
-        gfm(regTool, hWnd, pszName);
+        SaveWindowPlace(regTool, hWnd, pszName);
         if ((_bSubWindow != 0)) {
             HWND__* hWndChild = GetWindow(hWnd, 5);
             while ((hWndChild != null)) {
-                gfm(regTool, hWndChild, pszName);
+                SaveWindowPlace(regTool, hWndChild, pszName);
                 hWndChild = GetWindow(hWndChild, 2);
             }
         }
     }
     
     internal static unsafe void RegTool_RestoreWindows(CRegTool* regTool, HWND__* hWnd, char* pszName, int _bSubWindow) {
-        // Only the top window is centered when gfn returns 0. Children keep their current place.
-        if ((gfn(regTool, hWnd, pszName) == 0)) {
+        // Only the top window is centered when RestoreWindowPlace returns 0. Children keep their
+        // current place.
+        if ((RestoreWindowPlace(regTool, hWnd, pszName) == 0)) {
             GF_CenterWindow(hWnd);
         }
         if ((_bSubWindow != 0)) {
             HWND__* hWndChild = GetWindow(hWnd, 5);
             while ((hWndChild != null)) {
-                gfn(regTool, hWndChild, pszName);
+                RestoreWindowPlace(regTool, hWndChild, pszName);
                 hWndChild = GetWindow(hWndChild, 2);
             }
         }
@@ -734,10 +735,10 @@ internal unsafe partial class Module1 {
     }
     
     /// <summary>
-    /// Call again whenever re changes, or ra keeps the old length.
+    /// Call again whenever staticText changes, or staticLength keeps the old length.
     /// </summary>
     internal static unsafe void InitStaticLength() {
-        ra = wcslen(re);
+        staticLength = wcslen(staticText);
     }
     
     internal static unsafe int StringVPrintfWorkerW3(char* pszDest, uint cchDest, uint* pcchNewDestLength, char* pszFormat, sbyte* argList) {
@@ -961,7 +962,7 @@ internal unsafe partial class Module1 {
     }
     
     internal static unsafe char* wcsstr(char* _String, char* _SubStr) {
-        char* result = hrm(_String, _SubStr);
+        char* result = FindSubstring(_String, _SubStr);
         return result;
     }
     

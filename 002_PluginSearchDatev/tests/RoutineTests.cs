@@ -170,9 +170,9 @@ public unsafe class RoutineTests
         Assert.Equal(512 | 1, *(int*)((byte*)tool + 16));
         Module1.RegTool_ClearViewFlags(tool);
         Assert.Equal(1, *(int*)((byte*)tool + 16));
-        Module1.re = Text("abcd");
+        Module1.staticText = Text("abcd");
         Module1.InitStaticLength();
-        Assert.Equal(4u, Module1.ra);
+        Assert.Equal(4u, Module1.staticLength);
     }
 
     [Fact]
