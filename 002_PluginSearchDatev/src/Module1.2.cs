@@ -799,7 +799,7 @@ internal partial class Module1
     /// <summary>
     /// True when the two iterators point at different elements.
     /// </summary>
-    internal static unsafe bool IteratorsDiffer(std.id* iterator, std.id* _Right)
+    internal static unsafe bool IteratorsDiffer(std._Vector_const_iterator* iterator, std._Vector_const_iterator* _Right)
     {
         int result;
         if (!Module1.IteratorsEqual(iterator, _Right))
@@ -816,39 +816,39 @@ internal partial class Module1
     /// <summary>
     /// Builds an iterator at the current end pointer, stored at offset 4.
     /// </summary>
-    internal static unsafe std.ic* VectorEnd(std.ie* vector, std.ic* iterator)
+    internal static unsafe std._Vector_iterator* VectorEnd(std.vector_uint* vector, std._Vector_iterator* iterator)
     {
-        std.ig* ptr = (std.ig*)vector;
-        std.ig* container = Module1.GetVectorStorage(ptr);
+        std._Vector_val* ptr = (std._Vector_val*)vector;
+        std._Vector_val* container = Module1.GetVectorStorage(ptr);
         uint* last = *(uint**)((nint)ptr + 4);
-        std.ic* result = Module1.ConstructIterator(iterator, last, (std._Container_base0*)container);
+        std._Vector_iterator* result = Module1.ConstructIterator(iterator, last, (std._Container_base0*)container);
         return result;
     }
 
     /// <summary>
     /// Builds an iterator at the first element, stored at offset 0.
     /// </summary>
-    internal static unsafe std.ic* VectorBegin(std.ie* vector, std.ic* iterator)
+    internal static unsafe std._Vector_iterator* VectorBegin(std.vector_uint* vector, std._Vector_iterator* iterator)
     {
-        std.ig* ptr = (std.ig*)vector;
-        std.ig* container = Module1.GetVectorStorage(ptr);
+        std._Vector_val* ptr = (std._Vector_val*)vector;
+        std._Vector_val* container = Module1.GetVectorStorage(ptr);
         uint* first = *(uint**)ptr;
-        std.ic* result = Module1.ConstructIterator(iterator, first, (std._Container_base0*)container);
+        std._Vector_iterator* result = Module1.ConstructIterator(iterator, first, (std._Container_base0*)container);
         return result;
     }
 
-    internal static unsafe void VectorPushBack(std.ie* vector, uint* _Val)
+    internal static unsafe void VectorPushBack(std.vector_uint* vector, uint* _Val)
     {
         Module1.VectorEmplaceBack(vector, _Val);
     }
 
-    internal static unsafe std.ic* ConstructIterator(std.ic* iterator, uint* pointer, std._Container_base0* container)
+    internal static unsafe std._Vector_iterator* ConstructIterator(std._Vector_iterator* iterator, uint* pointer, std._Container_base0* container)
     {
-        Module1.InitializeIterator((std.id*)iterator, pointer, container);
+        Module1.InitializeIterator((std._Vector_const_iterator*)iterator, pointer, container);
         return iterator;
     }
 
-    internal static unsafe bool IteratorsEqual(std.id* iterator, std.id* _Right)
+    internal static unsafe bool IteratorsEqual(std._Vector_const_iterator* iterator, std._Vector_const_iterator* _Right)
     {
         Module1.CheckIteratorCompatibility(iterator, _Right);
         int result;
@@ -864,32 +864,32 @@ internal partial class Module1
         return result != 0;
     }
 
-    internal static unsafe std.id* InitializeIterator(std.id* iterator, uint* _Parg, std._Container_base0* _Pvector)
+    internal static unsafe std._Vector_const_iterator* InitializeIterator(std._Vector_const_iterator* iterator, uint* _Parg, std._Container_base0* _Pvector)
     {
         *(uint**)iterator = _Parg;
         AdoptIterator((std._Iterator_base0*)iterator, (void*)_Pvector);
         return iterator;
     }
 
-    internal static unsafe void CheckIteratorCompatibility(std.id* iterator, std.id* _Right)
+    internal static unsafe void CheckIteratorCompatibility(std._Vector_const_iterator* iterator, std._Vector_const_iterator* _Right)
     {
     }
 
-    internal static unsafe uint* UnwrapIterator(std.ic* _It)
+    internal static unsafe uint* UnwrapIterator(std._Vector_iterator* _It)
     {
         uint* ptr = Module1.IteratorUnwrapped(_It);
         return ptr;
     }
 
-    internal static unsafe uint* UnwrapConstIterator(std.ic* _It)
+    internal static unsafe uint* UnwrapConstIterator(std._Vector_iterator* _It)
     {
         uint* ptr = Module1.IteratorUnwrapped(_It);
         return ptr;
     }
 
-    internal static unsafe std.ig* GetVectorStorage(std.ig* _Val)
+    internal static unsafe std._Vector_val* GetVectorStorage(std._Vector_val* _Val)
     {
-        std.ig* ptr = _Val;
+        std._Vector_val* ptr = _Val;
         return ptr;
     }
 
@@ -897,9 +897,9 @@ internal partial class Module1
     /// When the end (offset 4) differs from the capacity end (offset 8), the value is written in
     /// place. Otherwise VectorEmplaceReallocate gets the end position.
     /// </summary>
-    internal static unsafe uint* VectorEmplaceBack(std.ie* vector, uint* value)
+    internal static unsafe uint* VectorEmplaceBack(std.vector_uint* vector, uint* value)
     {
-        std.ig* ptr = (std.ig*)vector;
+        std._Vector_val* ptr = (std._Vector_val*)vector;
         uint** ptr2 = (uint**)((nint)ptr + 4);
         uint* result;
         if (*ptr2 != *(uint**)((nint)ptr + 8))
@@ -915,13 +915,13 @@ internal partial class Module1
         return result;
     }
 
-    internal static unsafe uint* IteratorUnwrapped(std.ic* iterator)
+    internal static unsafe uint* IteratorUnwrapped(std._Vector_iterator* iterator)
     {
         uint* result = Module1.UnfancyPointer(*(uint**)iterator);
         return result;
     }
 
-    internal static unsafe void VerifyIteratorRange(std.ic* _First, std.ic* _Last)
+    internal static unsafe void VerifyIteratorRange(std._Vector_iterator* _First, std._Vector_iterator* _Last)
     {
     }
 
@@ -931,9 +931,9 @@ internal partial class Module1
         return result;
     }
 
-    internal static unsafe void SeekIterator(std.ic* _It, uint** _UIt)
+    internal static unsafe void SeekIterator(std._Vector_iterator* _It, uint** _UIt)
     {
-        Module1.IteratorSeekTo((std.id*)_It, *Module1.ForwardPointer(_UIt));
+        Module1.IteratorSeekTo((std._Vector_const_iterator*)_It, *Module1.ForwardPointer(_UIt));
     }
 
     internal static unsafe uint* ForwardValue(uint* _Arg)
@@ -945,9 +945,9 @@ internal partial class Module1
     /// <summary>
     /// Returns the slot just written, then moves the end pointer forward by one element.
     /// </summary>
-    internal static unsafe uint* VectorEmplaceBackInPlace(std.ie* vector, uint* value)
+    internal static unsafe uint* VectorEmplaceBackInPlace(std.vector_uint* vector, uint* value)
     {
-        std.ig* ptr = (std.ig*)vector;
+        std._Vector_val* ptr = (std._Vector_val*)vector;
         uint** ptr2 = (uint**)((nint)ptr + 4);
         uint* value2 = Module1.ForwardValue(value);
         Module1.ConstructAt(*ptr2, value2);
@@ -963,18 +963,18 @@ internal partial class Module1
         return ptr;
     }
 
-    internal static unsafe void IteratorSeekTo(std.id* iterator, uint* _It)
+    internal static unsafe void IteratorSeekTo(std._Vector_const_iterator* iterator, uint* _It)
     {
         *(uint**)iterator = Module1.UnfancyIteratorPointer(_It);
     }
 
-    internal static unsafe std.ih* VectorAllocator(std.ie* vector)
+    internal static unsafe std.allocator* VectorAllocator(std.vector_uint* vector)
     {
-        std.ih* result = Module1.AllocatorFromPair((std.ii*)vector);
+        std.allocator* result = Module1.AllocatorFromPair((std._Compressed_pair*)vector);
         return result;
     }
 
-    internal static unsafe void OrphanRange(std.ie* vector, uint* first, uint* last)
+    internal static unsafe void OrphanRange(std.vector_uint* vector, uint* first, uint* last)
     {
     }
 
@@ -982,10 +982,10 @@ internal partial class Module1
     /// Frees the old block, if there is one, before taking on the new one. Its size comes from the
     /// capacity, so _Newvec must already hold the copied elements.
     /// </summary>
-    internal static unsafe void VectorChangeArray(std.ie* vector, uint* _Newvec, uint _Newsize, uint _Newcapacity)
+    internal static unsafe void VectorChangeArray(std.vector_uint* vector, uint* _Newvec, uint _Newsize, uint _Newcapacity)
     {
-        std.ih* allocator = Module1.VectorAllocator(vector);
-        std.ig* ptr = (std.ig*)vector;
+        std.allocator* allocator = Module1.VectorAllocator(vector);
+        std._Vector_val* ptr = (std._Vector_val*)vector;
         uint** ptr2 = (uint**)ptr;
         uint** ptr3 = (uint**)((nint)ptr + 4);
         uint** ptr4 = (uint**)((nint)ptr + 8);
@@ -1007,7 +1007,7 @@ internal partial class Module1
     /// &gt; num2 - num/2 stops the growth from going over the maximum VectorMaxSize returns, and the
     /// maximum is used instead.
     /// </summary>
-    internal static unsafe uint VectorCalculateGrowth(std.ie* vector, uint _Newsize)
+    internal static unsafe uint VectorCalculateGrowth(std.vector_uint* vector, uint _Newsize)
     {
         uint num = Module1.VectorCapacity(vector);
         uint num2 = Module1.VectorMaxSize(vector);
@@ -1031,31 +1031,31 @@ internal partial class Module1
         return result;
     }
 
-    internal static unsafe void DeallocateElements(std.ih* allocator, uint* _Ptr, uint _Count)
+    internal static unsafe void DeallocateElements(std.allocator* allocator, uint* _Ptr, uint _Count)
     {
         Deallocate((void*)_Ptr, _Count * 4u);
     }
 
-    internal static unsafe std.ih* AllocatorFromPair(std.ii* pair)
+    internal static unsafe std.allocator* AllocatorFromPair(std._Compressed_pair* pair)
     {
-        std.ih* ptr = (std.ih*)pair;
+        std.allocator* ptr = (std.allocator*)pair;
         return ptr;
     }
 
-    internal static unsafe std.ih* VectorAllocatorConst(std.ie* vector)
+    internal static unsafe std.allocator* VectorAllocatorConst(std.vector_uint* vector)
     {
-        std.ih* result = Module1.AllocatorFromPairConst((std.ii*)vector);
+        std.allocator* result = Module1.AllocatorFromPairConst((std._Compressed_pair*)vector);
         return result;
     }
 
-    internal static unsafe uint VectorCapacity(std.ie* vector)
+    internal static unsafe uint VectorCapacity(std.vector_uint* vector)
     {
-        std.ig* ptr = (std.ig*)vector;
+        std._Vector_val* ptr = (std._Vector_val*)vector;
         uint result = (uint)(*(uint**)((nint)ptr + 8) - *(uint**)ptr);
         return result;
     }
 
-    internal static unsafe uint AllocatorMaxSize(std.ih* allocator)
+    internal static unsafe uint AllocatorMaxSize(std.allocator* allocator)
     {
         // 1073741823 is 0x3FFFFFFF, the most 4-byte elements whose byte size still fits in 32
         // bits.
@@ -1063,9 +1063,9 @@ internal partial class Module1
         return result;
     }
 
-    internal static unsafe std.ih* AllocatorFromPairConst(std.ii* pair)
+    internal static unsafe std.allocator* AllocatorFromPairConst(std._Compressed_pair* pair)
     {
-        std.ih* ptr = (std.ih*)pair;
+        std.allocator* ptr = (std.allocator*)pair;
         return ptr;
     }
 
@@ -1092,7 +1092,7 @@ internal partial class Module1
         *(uint*)@new(4u, (void*)Module1.Voidify(_Obj)) = *Module1.ForwardValue(value);
     }
 
-    internal static unsafe uint* AllocateAtLeast(std.ih* _Al, uint* _Count)
+    internal static unsafe uint* AllocateAtLeast(std.allocator* _Al, uint* _Count)
     {
         uint* result = Module1.AllocateElements(_Al, *_Count);
         return result;
@@ -1104,7 +1104,7 @@ internal partial class Module1
         return ptr;
     }
 
-    internal static unsafe void AllocatorConstruct(std.ih* allocator, uint* _Ptr, uint* value)
+    internal static unsafe void AllocatorConstruct(std.allocator* allocator, uint* _Ptr, uint* value)
     {
         *(uint*)@new(4u, (void*)_Ptr) = *Module1.ForwardValue(value);
     }
@@ -1115,7 +1115,7 @@ internal partial class Module1
         return result;
     }
 
-    internal static unsafe void DestroyRange(uint* _First, uint* _Last, std.ih* _Al)
+    internal static unsafe void DestroyRange(uint* _First, uint* _Last, std.allocator* _Al)
     {
     }
 
@@ -1129,19 +1129,19 @@ internal partial class Module1
     /// Sets the start to the current end, so the elements built so far are kept, and returns that
     /// end.
     /// </summary>
-    internal static unsafe uint* BackoutRelease(std.ij* backout)
+    internal static unsafe uint* BackoutRelease(std._Uninitialized_backout* backout)
     {
         *(uint**)backout = *(uint**)((nint)backout + 4);
         uint* result = *(uint**)((nint)backout + 4);
         return result;
     }
 
-    internal static unsafe void BackoutDestroy(std.ij* backout)
+    internal static unsafe void BackoutDestroy(std._Uninitialized_backout* backout)
     {
-        Module1.DestroyRange(*(uint**)backout, *(uint**)((nint)backout + 4), *(std.ih**)((nint)backout + 8));
+        Module1.DestroyRange(*(uint**)backout, *(uint**)((nint)backout + 4), *(std.allocator**)((nint)backout + 8));
     }
 
-    internal static unsafe uint* AllocateElements(std.ih* allocator, uint _Count)
+    internal static unsafe uint* AllocateElements(std.allocator* allocator, uint _Count)
     {
         uint* result = (uint*)Allocate(GetAllocationSize(_Count));
         return result;
@@ -1159,11 +1159,11 @@ internal partial class Module1
         return ptr;
     }
 
-    internal static unsafe void BackoutEmplaceBack(std.ij* backout, uint* value)
+    internal static unsafe void BackoutEmplaceBack(std._Uninitialized_backout* backout, uint* value)
     {
         uint* ptr = Module1.ForwardBackoutValue(value);
         uint* ptr2 = Module1.UnfancyBackoutPointer(*(uint**)((nint)backout + 4));
-        Module1.BackoutConstruct(*(std.ih**)((nint)backout + 8), ptr2, ptr);
+        Module1.BackoutConstruct(*(std.allocator**)((nint)backout + 8), ptr2, ptr);
         *(uint**)((nint)backout + 4) += 1;
     }
 
@@ -1173,7 +1173,7 @@ internal partial class Module1
         return ptr;
     }
 
-    internal static unsafe void BackoutConstruct(std.ih* allocator, uint* _Ptr, uint* value)
+    internal static unsafe void BackoutConstruct(std.allocator* allocator, uint* _Ptr, uint* value)
     {
         *(uint*)@new(4u, (void*)_Ptr) = *Module1.ForwardBackoutValue(value);
     }
@@ -1184,7 +1184,7 @@ internal partial class Module1
     /// </summary>
     internal static unsafe CCommonContactElement* GetContactById(CContactList* contactList, uint _dwID)
     {
-        uint num = Module1.ContactVectorSize((std.ik*)((nint)contactList + 4));
+        uint num = Module1.ContactVectorSize((std.vector_contact*)((nint)contactList + 4));
         CCommonContactElement* result;
         if (_dwID >= num)
         {
@@ -1192,7 +1192,7 @@ internal partial class Module1
         }
         else
         {
-            result = Module1.ContactVectorAt((std.ik*)((nint)contactList + 4), _dwID);
+            result = Module1.ContactVectorAt((std.vector_contact*)((nint)contactList + 4), _dwID);
         }
         return result;
     }
@@ -1211,7 +1211,7 @@ internal partial class Module1
         return result;
     }
 
-    internal static unsafe void DestroyContactRange(std.ik* contacts, CCommonContactElement* first, CCommonContactElement* last)
+    internal static unsafe void DestroyContactRange(std.vector_contact* contacts, CCommonContactElement* first, CCommonContactElement* last)
     {
     }
 }

@@ -139,7 +139,7 @@ internal unsafe partial class Module1
     /// elements before and after position copied around the new one, then VectorChangeArray.
     /// Returns the new element.
     /// </summary>
-    internal static uint* VectorEmplaceReallocate(std.ie* vector, uint* position, uint* value)
+    internal static uint* VectorEmplaceReallocate(std.vector_uint* vector, uint* position, uint* value)
     {
         uint* first = *(uint**)vector, last = *(uint**)((byte*)vector + 4);
         uint size = (uint)(last - first), at = (uint)(position - first);
@@ -152,7 +152,7 @@ internal unsafe partial class Module1
         return block + at;
     }
 
-    internal static uint VectorMaxSize(std.ie* vector)
+    internal static uint VectorMaxSize(std.vector_uint* vector)
     {
         return AllocatorMaxSize(VectorAllocatorConst(vector));
     }
@@ -186,13 +186,13 @@ internal unsafe partial class Module1
     }
 
     /// <summary>The number of contacts in the vector.</summary>
-    internal static uint ContactVectorSize(std.ik* contacts)
+    internal static uint ContactVectorSize(std.vector_contact* contacts)
     {
         return (uint)(*(CCommonContactElement**)((byte*)contacts + 4) - *(CCommonContactElement**)contacts);
     }
 
     /// <summary>The address of the contact at index.</summary>
-    internal static CCommonContactElement* ContactVectorAt(std.ik* contacts, uint index)
+    internal static CCommonContactElement* ContactVectorAt(std.vector_contact* contacts, uint index)
     {
         return *(CCommonContactElement**)contacts + index;
     }

@@ -58,32 +58,32 @@ namespace std
 {
     /// <summary>Vector iterator: the element pointer at 0.</summary>
     [StructLayout(LayoutKind.Sequential, Size = 4)]
-    internal struct ic { }
+    internal struct _Vector_iterator { }
 
     [StructLayout(LayoutKind.Sequential, Size = 4)]
-    internal struct id { }
+    internal struct _Vector_const_iterator { }
 
     /// <summary>Vector: first at 0, last at +4, end of capacity at +8.</summary>
     [StructLayout(LayoutKind.Sequential, Size = 12)]
-    internal struct ie { }
+    internal struct vector_uint { }
 
     [StructLayout(LayoutKind.Sequential, Size = 12)]
-    internal struct ig { }
+    internal struct _Vector_val { }
 
     /// <summary>The allocator: empty.</summary>
     [StructLayout(LayoutKind.Sequential, Size = 1)]
-    internal struct ih { }
+    internal struct allocator { }
 
     [StructLayout(LayoutKind.Sequential, Size = 12)]
-    internal struct ii { }
+    internal struct _Compressed_pair { }
 
     /// <summary>Backout: first at 0, last at +4, allocator at +8.</summary>
     [StructLayout(LayoutKind.Sequential, Size = 12)]
-    internal struct ij { }
+    internal struct _Uninitialized_backout { }
 
     /// <summary>The contact vector: first at 0, last at +4, end of capacity at +8.</summary>
     [StructLayout(LayoutKind.Sequential, Size = 12)]
-    internal struct ik { }
+    internal struct vector_contact { }
 
     [StructLayout(LayoutKind.Sequential, Size = 1)]
     internal struct _Container_base0 { }

@@ -283,7 +283,7 @@ public unsafe class RoutineTests
     [Fact]
     public void Vector_GrowsByHalfKeepsItsElementsAndFinds()
     {
-        std.ie* vector = Zeroed<std.ie>(12);
+        std.vector_uint* vector = Zeroed<std.vector_uint>(12);
         var capacities = new System.Collections.Generic.List<uint>();
         for (uint i = 1; i <= 10; i++)
         {
@@ -291,11 +291,11 @@ public unsafe class RoutineTests
             capacities.Add(Module1.VectorCapacity(vector));
         }
         Assert.Equal(new uint[] { 1, 2, 3, 4, 6, 6, 9, 9, 9, 13 }, capacities);
-        std.ic* begin = Zeroed<std.ic>(4), end = Zeroed<std.ic>(4);
+        std._Vector_iterator* begin = Zeroed<std._Vector_iterator>(4), end = Zeroed<std._Vector_iterator>(4);
         uint* first = Module1.UnwrapIterator(Module1.VectorBegin(vector, begin));
         uint* last = Module1.UnwrapIterator(Module1.VectorEnd(vector, end));
         Assert.Equal(Enumerable.Range(1, 10).Select(i => (uint)i), Enumerable.Range(0, 10).Select(i => first[i]));
-        Assert.True(Module1.IteratorsDiffer((std.id*)begin, (std.id*)end));
+        Assert.True(Module1.IteratorsDiffer((std._Vector_const_iterator*)begin, (std._Vector_const_iterator*)end));
         Assert.True(Module1.FindTrivial(first, last, 7) == first + 6);
         Assert.True(Module1.FindTrivial(first, last, 70) == last);
     }
