@@ -158,15 +158,13 @@ internal unsafe partial class Module1 {
     
     internal static unsafe int ListControl_IsItemSelected(HWND__* _hWndList, int _nPos) {
         // 4140 is LVM_GETITEMSTATE masked with LVIS_SELECTED. A selected item returns 2, not 1.
-        int result = SendMessage(_hWndList, 4140, ((uint)(_nPos)), 2);
-        return result;
+        return SendMessage(_hWndList, 4140, ((uint)(_nPos)), 2);
     }
     
     internal static unsafe int ListControl_GetSelectedItem(HWND__* _hWnd) {
         // 4108 is LVM_GETNEXTITEM starting from -1 with LVNI_SELECTED. The result is the first
         // selected index, or -1 when nothing is selected.
-        int pos = SendMessage(_hWnd, 4108, 4294967295U, 2);
-        return pos;
+        return SendMessage(_hWnd, 4108, 4294967295U, 2);
     }
     
     internal static unsafe void ListControl_DeleteItem(HWND__* _hWnd, int _nPos, int _bDeleteObject) {
@@ -203,8 +201,7 @@ internal unsafe partial class Module1 {
     }
     
     internal static unsafe int DrawText(HDC__* hdc, char* lpchText, int cchText, tagRECT* lprc, uint format) {
-        int result = DrawTextW(hdc, lpchText, cchText, lprc, format);
-        return result;
+        return DrawTextW(hdc, lpchText, cchText, lprc, format);
     }
     
     internal static unsafe int StringValidateDestW2(char* pszDest, uint cchDest, uint cchMax) {
@@ -257,8 +254,7 @@ internal unsafe partial class Module1 {
     }
     
     internal static unsafe int SendMessage(HWND__* hWnd, uint Msg, uint wParam, int lParam) {
-        int result = SendMessageW(hWnd, Msg, wParam, lParam);
-        return result;
+        return SendMessageW(hWnd, Msg, wParam, lParam);
     }
     
     /// <summary>
@@ -347,8 +343,7 @@ internal unsafe partial class Module1 {
     }
     
     internal static unsafe uint Md5I(Cmd5* md5, uint x, uint y, uint z) {
-        uint result = (y ^ (x | ~z));
-        return result;
+        return (y ^ (x | ~z));
     }
     
     internal static unsafe void Md5II(Cmd5* md5, uint* a, uint b, uint c, uint d, uint x, uint s, uint ac) {
@@ -361,8 +356,7 @@ internal unsafe partial class Module1 {
     }
     
     internal static unsafe uint Md5H(Cmd5* md5, uint x, uint y, uint z) {
-        uint result = ((x ^ y) ^ z);
-        return result;
+        return ((x ^ y) ^ z);
     }
     
     internal static unsafe void Md5HH(Cmd5* md5, uint* a, uint b, uint c, uint d, uint x, uint s, uint ac) {
@@ -375,9 +369,8 @@ internal unsafe partial class Module1 {
     }
     
     internal static unsafe uint Md5G(Cmd5* md5, uint x, uint y, uint z) {
-        uint result = ((x & z) 
+        return ((x & z) 
                     | (y & ~z));
-        return result;
     }
     
     internal static unsafe void Md5GG(Cmd5* md5, uint* a, uint b, uint c, uint d, uint x, uint s, uint ac) {
@@ -390,18 +383,16 @@ internal unsafe partial class Module1 {
     }
     
     internal static unsafe uint Md5F(Cmd5* md5, uint x, uint y, uint z) {
-        uint result = ((x & y) 
+        return ((x & y) 
                     | (~x & z));
-        return result;
     }
     
     /// <summary>
     /// C# masks shift counts to five bits, so n = 0 gives x | x = x rather than an undefined shift.
     /// </summary>
     internal static unsafe uint Md5RotateLeft(Cmd5* md5, uint x, uint n) {
-        uint result = ((x << ((int)(n))) 
+        return ((x << ((int)(n))) 
                     | (x >> (32 - ((int)(n)))));
-        return result;
     }
     
     /// <summary>
@@ -469,8 +460,7 @@ internal unsafe partial class Module1 {
     /// </summary>
     internal static unsafe byte* Md5GetDigest(Cmd5* md5) {
         Md5Final(md5);
-        byte* result = ((byte*)md5 + 88);
-        return result;
+        return ((byte*)md5 + 88);
     }
     
     internal static unsafe Cmd5* Md5Construct(Cmd5* md5) {
@@ -543,13 +533,9 @@ internal unsafe partial class Module1 {
     }
     
     internal static unsafe int RegTool_WriteString(CRegTool* regTool, char* pszValueName, char* pszValue) {
-        int functionReturnValue;
-        int rc;
         // REG_SZ (type 1) is stored with its terminator. Example: "abc" takes 8 bytes.
         uint byteCount = ((wcslen(pszValue) + 1) * 2);
-        rc = RegSetValueExW(*(HKEY__**)((byte*)regTool + 8), pszValueName, 0, 1, ((byte*)(pszValue)), byteCount);
-        functionReturnValue = rc;
-        return functionReturnValue;
+        return RegSetValueExW(*(HKEY__**)((byte*)regTool + 8), pszValueName, 0, 1, ((byte*)(pszValue)), byteCount);
     }
     
     internal static unsafe void RegTool_WriteBinary(CRegTool* regTool, char* pszValueName, void* pData, uint cbData) {
@@ -689,8 +675,7 @@ internal unsafe partial class Module1 {
     }
     
     internal static unsafe int MessageBox(HWND__* hWnd, char* lpText, char* lpCaption, uint uType) {
-        int result = MessageBoxW(hWnd, lpText, lpCaption, uType);
-        return result;
+        return MessageBoxW(hWnd, lpText, lpCaption, uType);
     }
     
     /// <summary>
@@ -822,13 +807,11 @@ internal unsafe partial class Module1 {
     }
     
     internal static unsafe uint GetPrivateProfileString(char* lpAppName, char* lpKeyName, char* lpDefault, char* lpReturnedString, uint nSize, char* lpFileName) {
-        uint result = GetPrivateProfileStringW(lpAppName, lpKeyName, lpDefault, lpReturnedString, nSize, lpFileName);
-        return result;
+        return GetPrivateProfileStringW(lpAppName, lpKeyName, lpDefault, lpReturnedString, nSize, lpFileName);
     }
     
     internal static unsafe int CreateDirectory(char* lpPathName, _SECURITY_ATTRIBUTES* lpSecurityAttributes) {
-        int result = CreateDirectoryW(lpPathName, lpSecurityAttributes);
-        return result;
+        return CreateDirectoryW(lpPathName, lpSecurityAttributes);
     }
     
     /// <summary>
@@ -855,13 +838,11 @@ internal unsafe partial class Module1 {
     }
     
     internal static unsafe int DeleteFile(char* lpFileName) {
-        int result = DeleteFileW(lpFileName);
-        return result;
+        return DeleteFileW(lpFileName);
     }
     
     internal static unsafe int CopyFile(char* lpExistingFileName, char* lpNewFileName, int bFailIfExists) {
-        int result = CopyFileW(lpExistingFileName, lpNewFileName, bFailIfExists);
-        return result;
+        return CopyFileW(lpExistingFileName, lpNewFileName, bFailIfExists);
     }
     
     internal static unsafe int StringLengthWorkerW2(char* psz, uint cchMax, uint* pcchLength) {
@@ -962,8 +943,7 @@ internal unsafe partial class Module1 {
     }
     
     internal static unsafe char* wcsstr(char* _String, char* _SubStr) {
-        char* result = FindSubstring(_String, _SubStr);
-        return result;
+        return FindSubstring(_String, _SubStr);
     }
     
     internal static unsafe int StringVPrintfWorkerW5(char* pszDest, uint cchDest, uint* pcchNewDestLength, char* pszFormat, sbyte* argList) {

@@ -116,12 +116,12 @@ internal unsafe partial class Module1
     /// GetHighlightBrush (92) the colour at 20, the brush at 96 the alternate colour (56), and
     /// GetStatusBrush (100) the colour at 32.
     /// </summary>
-    internal static void CreateBrushes(CHimDlgColors* a)
+    internal static void CreateBrushes(CHimDlgColors* colors)
     {
         int* colourOf = stackalloc int[] { 4, 24, 28, 60, 40, 20, 56, 32 };
         for (int i = 0; i < 8; i++)
         {
-            *(HBRUSH__**)((byte*)a + 72 + 4 * i) = CreateSolidBrush(*(uint*)((byte*)a + colourOf[i]));
+            *(HBRUSH__**)((byte*)colors + 72 + 4 * i) = CreateSolidBrush(*(uint*)((byte*)colors + colourOf[i]));
         }
     }
 

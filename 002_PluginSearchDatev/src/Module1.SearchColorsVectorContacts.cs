@@ -7,15 +7,14 @@ internal partial class Module1
         // The count field sits at offset 5024, directly before the first result slot at 5028; a
         // zero count is still reported as one result when the first slot's character at offset 4
         // (5032) is non-zero.
-        uint b = (uint)(*(int*)((nint)callStruct + 5024));
+        uint count = *(uint*)((nint)callStruct + 5024);
         // Only slot 0 is probed here, so a zero count can turn into at most one result, never
         // more.
-        if (b == 0u && *(ushort*)((nint)callStruct + 5028 + 4) != 0)
+        if (count == 0u && *(ushort*)((nint)callStruct + 5028 + 4) != 0)
         {
-            b = 1u;
+            count = 1u;
         }
-        uint c = b;
-        return c;
+        return count;
     }
 
     internal static unsafe tag_search_result_struct* GetSearchResult(CHimCallStruct* callStruct, uint index)
@@ -28,32 +27,29 @@ internal partial class Module1
         }
         // Each slot is 3908 bytes from 5028; slot 3 starts at 5028 + 3 * 3908 = 16752 and ends at
         // 20660.
-        tag_search_result_struct* b = (tag_search_result_struct*)((nint)callStruct + 5028 + (int)(index * 3908u));
-        return b;
+        return (tag_search_result_struct*)((nint)callStruct + 5028 + (int)(index * 3908u));
     }
 
     internal static unsafe tag_search_result_struct* GetCurrentSearchResult(CHimCallStruct* callStruct, char* id)
     {
         // The selected index is read from offset 32, the same field SelectSearchResult writes, and
         // GetSearchResult clamps it to slot 0 when it is 4 or more.
-        tag_search_result_struct* b = Module1.GetSearchResult(callStruct, (uint)(*(int*)((nint)callStruct + 32)));
+        tag_search_result_struct* result = Module1.GetSearchResult(callStruct, *(uint*)((nint)callStruct + 32));
         // The result counts as current only if its identifier at offset 2052 equals id exactly,
         // because wcscmp is case-sensitive; on a mismatch the caller gets null, so every caller
         // must check for null.
-        if (Module1.wcscmp((char*)((nint)b + 2052), id) != 0)
+        if (Module1.wcscmp((char*)((nint)result + 2052), id) != 0)
         {
-            b = null;
+            result = null;
         }
-        tag_search_result_struct* c = b;
-        return c;
+        return result;
     }
 
     internal static unsafe int MatchesCallString(CHimCallStruct* callStruct, char* text)
     {
         // Returns 1 only on an exact, case-sensitive match with the string at offset 4896, and 0
         // otherwise.
-        int result = (Module1.wcscmp(text, (char*)((nint)callStruct + 4896)) != 0) ? 0 : 1;
-        return result;
+        return (Module1.wcscmp(text, (char*)((nint)callStruct + 4896)) != 0) ? 0 : 1;
     }
 
     internal static unsafe void SelectSearchResult(CHimCallStruct* callStruct, HWND__* window, uint index)
@@ -209,9 +205,9 @@ internal partial class Module1
     /// The old brushes are freed and every colour is zeroed before the new scheme is applied.
     /// Scheme numbers above 4 match no case, so the dialog keeps all-zero colours and no brushes.
     /// </summary>
-    internal static unsafe void ApplyColorScheme(CHimDlgColors* a, uint scheme)
+    internal static unsafe void ApplyColorScheme(CHimDlgColors* colors, uint scheme)
     {
-        Module1.ReleaseColors(a);
+        Module1.ReleaseColors(colors);
         // Each colour is passed through GetNearestColor on the screen DC so it matches the
         // display's palette. The DC is released at the end on every path.
         HDC__* windowDC = GetWindowDC(null);
@@ -224,44 +220,27 @@ internal partial class Module1
                     uint alternate = 16119285u;
                     uint panel = 16579836u;
                     uint text = 0u;
-                    uint nearestColor6 = Module1.GetNearestColor(windowDC, background);
-                    *(int*)((nint)a + 4) = (int)nearestColor6;
-                    uint nearestColor7 = Module1.GetNearestColor(windowDC, 12599360u);
-                    *(int*)((nint)a + 8) = (int)nearestColor7;
-                    uint nearestColor8 = Module1.GetNearestColor(windowDC, 0u);
-                    *(int*)((nint)a + 12) = (int)nearestColor8;
-                    uint nearestColor9 = Module1.GetNearestColor(windowDC, 10526880u);
-                    *(int*)((nint)a + 16) = (int)nearestColor9;
-                    uint nearestColor10 = Module1.GetNearestColor(windowDC, 14120960u);
-                    *(int*)((nint)a + 20) = (int)nearestColor10;
-                    uint nearestColor11 = Module1.GetNearestColor(windowDC, 12632256u);
-                    *(int*)((nint)a + 24) = (int)nearestColor11;
-                    uint nearestColor12 = Module1.GetNearestColor(windowDC, background);
-                    *(int*)((nint)a + 28) = (int)nearestColor12;
-                    uint nearestColor13 = Module1.GetNearestColor(windowDC, 13421772u);
-                    *(int*)((nint)a + 32) = (int)nearestColor13;
-                    uint nearestColor14 = Module1.GetNearestColor(windowDC, 8421504u);
-                    *(int*)((nint)a + 36) = (int)nearestColor14;
-                    uint nearestColor15 = Module1.GetNearestColor(windowDC, 15790320u);
-                    *(int*)((nint)a + 40) = (int)nearestColor15;
-                    uint nearestColor16 = Module1.GetNearestColor(windowDC, 0u);
-                    *(int*)((nint)a + 44) = (int)nearestColor16;
-                    uint nearestColor17 = Module1.GetNearestColor(windowDC, text);
-                    *(int*)((nint)a + 48) = (int)nearestColor17;
-                    uint nearestColor18 = Module1.GetNearestColor(windowDC, 8355711u);
-                    *(int*)((nint)a + 52) = (int)nearestColor18;
-                    uint nearestColor19 = Module1.GetNearestColor(windowDC, alternate);
-                    *(int*)((nint)a + 56) = (int)nearestColor19;
-                    uint nearestColor20 = Module1.GetNearestColor(windowDC, panel);
-                    *(int*)((nint)a + 60) = (int)nearestColor20;
+                    *(uint*)((nint)colors + 4) = Module1.GetNearestColor(windowDC, background);
+                    *(uint*)((nint)colors + 8) = Module1.GetNearestColor(windowDC, 12599360u);
+                    *(uint*)((nint)colors + 12) = Module1.GetNearestColor(windowDC, 0u);
+                    *(uint*)((nint)colors + 16) = Module1.GetNearestColor(windowDC, 10526880u);
+                    *(uint*)((nint)colors + 20) = Module1.GetNearestColor(windowDC, 14120960u);
+                    *(uint*)((nint)colors + 24) = Module1.GetNearestColor(windowDC, 12632256u);
+                    *(uint*)((nint)colors + 28) = Module1.GetNearestColor(windowDC, background);
+                    *(uint*)((nint)colors + 32) = Module1.GetNearestColor(windowDC, 13421772u);
+                    *(uint*)((nint)colors + 36) = Module1.GetNearestColor(windowDC, 8421504u);
+                    *(uint*)((nint)colors + 40) = Module1.GetNearestColor(windowDC, 15790320u);
+                    *(uint*)((nint)colors + 44) = Module1.GetNearestColor(windowDC, 0u);
+                    *(uint*)((nint)colors + 48) = Module1.GetNearestColor(windowDC, text);
+                    *(uint*)((nint)colors + 52) = Module1.GetNearestColor(windowDC, 8355711u);
+                    *(uint*)((nint)colors + 56) = Module1.GetNearestColor(windowDC, alternate);
+                    *(uint*)((nint)colors + 60) = Module1.GetNearestColor(windowDC, panel);
                     // Offset 68 is written before offset 64; each is set once, so the order does
                     // not change the result.
-                    uint nearestColor21 = Module1.GetNearestColor(windowDC, 255u);
-                    *(int*)((nint)a + 68) = (int)nearestColor21;
-                    uint nearestColor22 = Module1.GetNearestColor(windowDC, text);
-                    *(int*)((nint)a + 64) = (int)nearestColor22;
+                    *(uint*)((nint)colors + 68) = Module1.GetNearestColor(windowDC, 255u);
+                    *(uint*)((nint)colors + 64) = Module1.GetNearestColor(windowDC, text);
                     // CreateBrushes is called only after every colour slot is filled.
-                    Module1.CreateBrushes(a);
+                    Module1.CreateBrushes(colors);
                     break;
                 }
             case 1u:
@@ -270,41 +249,24 @@ internal partial class Module1
                     uint alternate = 6579300u;
                     uint panel = 9211020u;
                     uint text = 15138815u;
-                    uint nearestColor23 = Module1.GetNearestColor(windowDC, background);
-                    *(int*)((nint)a + 4) = (int)nearestColor23;
-                    uint nearestColor24 = Module1.GetNearestColor(windowDC, 12615808u);
-                    *(int*)((nint)a + 8) = (int)nearestColor24;
-                    uint nearestColor25 = Module1.GetNearestColor(windowDC, 16448255u);
-                    *(int*)((nint)a + 12) = (int)nearestColor25;
-                    uint nearestColor26 = Module1.GetNearestColor(windowDC, 8355711u);
-                    *(int*)((nint)a + 16) = (int)nearestColor26;
-                    uint nearestColor27 = Module1.GetNearestColor(windowDC, background);
-                    *(int*)((nint)a + 20) = (int)nearestColor27;
-                    uint nearestColor28 = Module1.GetNearestColor(windowDC, background);
-                    *(int*)((nint)a + 24) = (int)nearestColor28;
-                    uint nearestColor29 = Module1.GetNearestColor(windowDC, panel);
-                    *(int*)((nint)a + 28) = (int)nearestColor29;
-                    uint nearestColor30 = Module1.GetNearestColor(windowDC, 2960685u);
-                    *(int*)((nint)a + 32) = (int)nearestColor30;
-                    uint nearestColor31 = Module1.GetNearestColor(windowDC, 5592405u);
-                    *(int*)((nint)a + 36) = (int)nearestColor31;
-                    uint nearestColor32 = Module1.GetNearestColor(windowDC, panel);
-                    *(int*)((nint)a + 40) = (int)nearestColor32;
-                    uint nearestColor33 = Module1.GetNearestColor(windowDC, 2162687u);
-                    *(int*)((nint)a + 44) = (int)nearestColor33;
-                    uint nearestColor34 = Module1.GetNearestColor(windowDC, text);
-                    *(int*)((nint)a + 48) = (int)nearestColor34;
-                    uint nearestColor35 = Module1.GetNearestColor(windowDC, 12632256u);
-                    *(int*)((nint)a + 52) = (int)nearestColor35;
-                    uint nearestColor36 = Module1.GetNearestColor(windowDC, alternate);
-                    *(int*)((nint)a + 56) = (int)nearestColor36;
-                    uint nearestColor37 = Module1.GetNearestColor(windowDC, panel);
-                    *(int*)((nint)a + 60) = (int)nearestColor37;
-                    uint nearestColor38 = Module1.GetNearestColor(windowDC, 49344u);
-                    *(int*)((nint)a + 68) = (int)nearestColor38;
-                    uint nearestColor39 = Module1.GetNearestColor(windowDC, text);
-                    *(int*)((nint)a + 64) = (int)nearestColor39;
-                    Module1.CreateBrushes(a);
+                    *(uint*)((nint)colors + 4) = Module1.GetNearestColor(windowDC, background);
+                    *(uint*)((nint)colors + 8) = Module1.GetNearestColor(windowDC, 12615808u);
+                    *(uint*)((nint)colors + 12) = Module1.GetNearestColor(windowDC, 16448255u);
+                    *(uint*)((nint)colors + 16) = Module1.GetNearestColor(windowDC, 8355711u);
+                    *(uint*)((nint)colors + 20) = Module1.GetNearestColor(windowDC, background);
+                    *(uint*)((nint)colors + 24) = Module1.GetNearestColor(windowDC, background);
+                    *(uint*)((nint)colors + 28) = Module1.GetNearestColor(windowDC, panel);
+                    *(uint*)((nint)colors + 32) = Module1.GetNearestColor(windowDC, 2960685u);
+                    *(uint*)((nint)colors + 36) = Module1.GetNearestColor(windowDC, 5592405u);
+                    *(uint*)((nint)colors + 40) = Module1.GetNearestColor(windowDC, panel);
+                    *(uint*)((nint)colors + 44) = Module1.GetNearestColor(windowDC, 2162687u);
+                    *(uint*)((nint)colors + 48) = Module1.GetNearestColor(windowDC, text);
+                    *(uint*)((nint)colors + 52) = Module1.GetNearestColor(windowDC, 12632256u);
+                    *(uint*)((nint)colors + 56) = Module1.GetNearestColor(windowDC, alternate);
+                    *(uint*)((nint)colors + 60) = Module1.GetNearestColor(windowDC, panel);
+                    *(uint*)((nint)colors + 68) = Module1.GetNearestColor(windowDC, 49344u);
+                    *(uint*)((nint)colors + 64) = Module1.GetNearestColor(windowDC, text);
+                    Module1.CreateBrushes(colors);
                     break;
                 }
             case 2u:
@@ -313,41 +275,24 @@ internal partial class Module1
                     uint alternate = 15790330u;
                     uint panel = 16777215u;
                     uint text = 4144959u;
-                    uint nearestColor40 = Module1.GetNearestColor(windowDC, background);
-                    *(int*)((nint)a + 4) = (int)nearestColor40;
-                    uint nearestColor41 = Module1.GetNearestColor(windowDC, 16744576u);
-                    *(int*)((nint)a + 8) = (int)nearestColor41;
-                    uint nearestColor42 = Module1.GetNearestColor(windowDC, 4144959u);
-                    *(int*)((nint)a + 12) = (int)nearestColor42;
-                    uint nearestColor43 = Module1.GetNearestColor(windowDC, 8355711u);
-                    *(int*)((nint)a + 16) = (int)nearestColor43;
-                    uint nearestColor44 = Module1.GetNearestColor(windowDC, background);
-                    *(int*)((nint)a + 20) = (int)nearestColor44;
-                    uint nearestColor45 = Module1.GetNearestColor(windowDC, background);
-                    *(int*)((nint)a + 24) = (int)nearestColor45;
-                    uint nearestColor46 = Module1.GetNearestColor(windowDC, panel);
-                    *(int*)((nint)a + 28) = (int)nearestColor46;
-                    uint nearestColor47 = Module1.GetNearestColor(windowDC, 16119285u);
-                    *(int*)((nint)a + 32) = (int)nearestColor47;
-                    uint nearestColor48 = Module1.GetNearestColor(windowDC, 14606046u);
-                    *(int*)((nint)a + 36) = (int)nearestColor48;
-                    uint nearestColor49 = Module1.GetNearestColor(windowDC, panel);
-                    *(int*)((nint)a + 40) = (int)nearestColor49;
-                    uint nearestColor50 = Module1.GetNearestColor(windowDC, 16727871u);
-                    *(int*)((nint)a + 44) = (int)nearestColor50;
-                    uint nearestColor51 = Module1.GetNearestColor(windowDC, text);
-                    *(int*)((nint)a + 48) = (int)nearestColor51;
-                    uint nearestColor52 = Module1.GetNearestColor(windowDC, 8355711u);
-                    *(int*)((nint)a + 52) = (int)nearestColor52;
-                    uint nearestColor53 = Module1.GetNearestColor(windowDC, alternate);
-                    *(int*)((nint)a + 56) = (int)nearestColor53;
-                    uint nearestColor54 = Module1.GetNearestColor(windowDC, panel);
-                    *(int*)((nint)a + 60) = (int)nearestColor54;
-                    uint nearestColor55 = Module1.GetNearestColor(windowDC, 255u);
-                    *(int*)((nint)a + 68) = (int)nearestColor55;
-                    uint nearestColor56 = Module1.GetNearestColor(windowDC, text);
-                    *(int*)((nint)a + 64) = (int)nearestColor56;
-                    Module1.CreateBrushes(a);
+                    *(uint*)((nint)colors + 4) = Module1.GetNearestColor(windowDC, background);
+                    *(uint*)((nint)colors + 8) = Module1.GetNearestColor(windowDC, 16744576u);
+                    *(uint*)((nint)colors + 12) = Module1.GetNearestColor(windowDC, 4144959u);
+                    *(uint*)((nint)colors + 16) = Module1.GetNearestColor(windowDC, 8355711u);
+                    *(uint*)((nint)colors + 20) = Module1.GetNearestColor(windowDC, background);
+                    *(uint*)((nint)colors + 24) = Module1.GetNearestColor(windowDC, background);
+                    *(uint*)((nint)colors + 28) = Module1.GetNearestColor(windowDC, panel);
+                    *(uint*)((nint)colors + 32) = Module1.GetNearestColor(windowDC, 16119285u);
+                    *(uint*)((nint)colors + 36) = Module1.GetNearestColor(windowDC, 14606046u);
+                    *(uint*)((nint)colors + 40) = Module1.GetNearestColor(windowDC, panel);
+                    *(uint*)((nint)colors + 44) = Module1.GetNearestColor(windowDC, 16727871u);
+                    *(uint*)((nint)colors + 48) = Module1.GetNearestColor(windowDC, text);
+                    *(uint*)((nint)colors + 52) = Module1.GetNearestColor(windowDC, 8355711u);
+                    *(uint*)((nint)colors + 56) = Module1.GetNearestColor(windowDC, alternate);
+                    *(uint*)((nint)colors + 60) = Module1.GetNearestColor(windowDC, panel);
+                    *(uint*)((nint)colors + 68) = Module1.GetNearestColor(windowDC, 255u);
+                    *(uint*)((nint)colors + 64) = Module1.GetNearestColor(windowDC, text);
+                    Module1.CreateBrushes(colors);
                     break;
                 }
             case 3u:
@@ -356,41 +301,24 @@ internal partial class Module1
                     uint alternate = 16772070u;
                     uint panel = 16775925u;
                     uint text = 5586751u;
-                    uint nearestColor57 = Module1.GetNearestColor(windowDC, background);
-                    *(int*)((nint)a + 4) = (int)nearestColor57;
-                    uint nearestColor58 = Module1.GetNearestColor(windowDC, 16744576u);
-                    *(int*)((nint)a + 8) = (int)nearestColor58;
-                    uint nearestColor59 = Module1.GetNearestColor(windowDC, 16777152u);
-                    *(int*)((nint)a + 12) = (int)nearestColor59;
-                    uint nearestColor60 = Module1.GetNearestColor(windowDC, 12632192u);
-                    *(int*)((nint)a + 16) = (int)nearestColor60;
-                    uint nearestColor61 = Module1.GetNearestColor(windowDC, background);
-                    *(int*)((nint)a + 20) = (int)nearestColor61;
-                    uint nearestColor62 = Module1.GetNearestColor(windowDC, background);
-                    *(int*)((nint)a + 24) = (int)nearestColor62;
-                    uint nearestColor63 = Module1.GetNearestColor(windowDC, panel);
-                    *(int*)((nint)a + 28) = (int)nearestColor63;
-                    uint nearestColor64 = Module1.GetNearestColor(windowDC, 8404799u);
-                    *(int*)((nint)a + 32) = (int)nearestColor64;
-                    uint nearestColor65 = Module1.GetNearestColor(windowDC, 12615551u);
-                    *(int*)((nint)a + 36) = (int)nearestColor65;
-                    uint nearestColor66 = Module1.GetNearestColor(windowDC, panel);
-                    *(int*)((nint)a + 40) = (int)nearestColor66;
-                    uint nearestColor67 = Module1.GetNearestColor(windowDC, 16711680u);
-                    *(int*)((nint)a + 44) = (int)nearestColor67;
-                    uint nearestColor68 = Module1.GetNearestColor(windowDC, text);
-                    *(int*)((nint)a + 48) = (int)nearestColor68;
-                    uint nearestColor69 = Module1.GetNearestColor(windowDC, 8355711u);
-                    *(int*)((nint)a + 52) = (int)nearestColor69;
-                    uint nearestColor70 = Module1.GetNearestColor(windowDC, alternate);
-                    *(int*)((nint)a + 56) = (int)nearestColor70;
-                    uint nearestColor71 = Module1.GetNearestColor(windowDC, panel);
-                    *(int*)((nint)a + 60) = (int)nearestColor71;
-                    uint nearestColor72 = Module1.GetNearestColor(windowDC, 255u);
-                    *(int*)((nint)a + 68) = (int)nearestColor72;
-                    uint nearestColor73 = Module1.GetNearestColor(windowDC, text);
-                    *(int*)((nint)a + 64) = (int)nearestColor73;
-                    Module1.CreateBrushes(a);
+                    *(uint*)((nint)colors + 4) = Module1.GetNearestColor(windowDC, background);
+                    *(uint*)((nint)colors + 8) = Module1.GetNearestColor(windowDC, 16744576u);
+                    *(uint*)((nint)colors + 12) = Module1.GetNearestColor(windowDC, 16777152u);
+                    *(uint*)((nint)colors + 16) = Module1.GetNearestColor(windowDC, 12632192u);
+                    *(uint*)((nint)colors + 20) = Module1.GetNearestColor(windowDC, background);
+                    *(uint*)((nint)colors + 24) = Module1.GetNearestColor(windowDC, background);
+                    *(uint*)((nint)colors + 28) = Module1.GetNearestColor(windowDC, panel);
+                    *(uint*)((nint)colors + 32) = Module1.GetNearestColor(windowDC, 8404799u);
+                    *(uint*)((nint)colors + 36) = Module1.GetNearestColor(windowDC, 12615551u);
+                    *(uint*)((nint)colors + 40) = Module1.GetNearestColor(windowDC, panel);
+                    *(uint*)((nint)colors + 44) = Module1.GetNearestColor(windowDC, 16711680u);
+                    *(uint*)((nint)colors + 48) = Module1.GetNearestColor(windowDC, text);
+                    *(uint*)((nint)colors + 52) = Module1.GetNearestColor(windowDC, 8355711u);
+                    *(uint*)((nint)colors + 56) = Module1.GetNearestColor(windowDC, alternate);
+                    *(uint*)((nint)colors + 60) = Module1.GetNearestColor(windowDC, panel);
+                    *(uint*)((nint)colors + 68) = Module1.GetNearestColor(windowDC, 255u);
+                    *(uint*)((nint)colors + 64) = Module1.GetNearestColor(windowDC, text);
+                    Module1.CreateBrushes(colors);
                     break;
                 }
             case 4u:
@@ -399,41 +327,24 @@ internal partial class Module1
                     uint alternate = 15790335u;
                     uint panel = 16448255u;
                     uint text = 16448u;
-                    uint nearestColor74 = Module1.GetNearestColor(windowDC, background);
-                    *(int*)((nint)a + 4) = (int)nearestColor74;
-                    uint nearestColor75 = Module1.GetNearestColor(windowDC, 16744576u);
-                    *(int*)((nint)a + 8) = (int)nearestColor75;
-                    uint nearestColor76 = Module1.GetNearestColor(windowDC, 12648384u);
-                    *(int*)((nint)a + 12) = (int)nearestColor76;
-                    uint nearestColor77 = Module1.GetNearestColor(windowDC, 8437888u);
-                    *(int*)((nint)a + 16) = (int)nearestColor77;
-                    uint nearestColor78 = Module1.GetNearestColor(windowDC, background);
-                    *(int*)((nint)a + 20) = (int)nearestColor78;
-                    uint nearestColor79 = Module1.GetNearestColor(windowDC, background);
-                    *(int*)((nint)a + 24) = (int)nearestColor79;
-                    uint nearestColor80 = Module1.GetNearestColor(windowDC, panel);
-                    *(int*)((nint)a + 28) = (int)nearestColor80;
-                    uint nearestColor81 = Module1.GetNearestColor(windowDC, 6579340u);
-                    *(int*)((nint)a + 32) = (int)nearestColor81;
-                    uint nearestColor82 = Module1.GetNearestColor(windowDC, 8421568u);
-                    *(int*)((nint)a + 36) = (int)nearestColor82;
-                    uint nearestColor83 = Module1.GetNearestColor(windowDC, panel);
-                    *(int*)((nint)a + 40) = (int)nearestColor83;
-                    uint nearestColor84 = Module1.GetNearestColor(windowDC, 32896u);
-                    *(int*)((nint)a + 44) = (int)nearestColor84;
-                    uint nearestColor85 = Module1.GetNearestColor(windowDC, text);
-                    *(int*)((nint)a + 48) = (int)nearestColor85;
-                    uint nearestColor86 = Module1.GetNearestColor(windowDC, 8355711u);
-                    *(int*)((nint)a + 52) = (int)nearestColor86;
-                    uint nearestColor87 = Module1.GetNearestColor(windowDC, alternate);
-                    *(int*)((nint)a + 56) = (int)nearestColor87;
-                    uint nearestColor88 = Module1.GetNearestColor(windowDC, panel);
-                    *(int*)((nint)a + 60) = (int)nearestColor88;
-                    uint nearestColor89 = Module1.GetNearestColor(windowDC, 255u);
-                    *(int*)((nint)a + 68) = (int)nearestColor89;
-                    uint nearestColor90 = Module1.GetNearestColor(windowDC, text);
-                    *(int*)((nint)a + 64) = (int)nearestColor90;
-                    Module1.CreateBrushes(a);
+                    *(uint*)((nint)colors + 4) = Module1.GetNearestColor(windowDC, background);
+                    *(uint*)((nint)colors + 8) = Module1.GetNearestColor(windowDC, 16744576u);
+                    *(uint*)((nint)colors + 12) = Module1.GetNearestColor(windowDC, 12648384u);
+                    *(uint*)((nint)colors + 16) = Module1.GetNearestColor(windowDC, 8437888u);
+                    *(uint*)((nint)colors + 20) = Module1.GetNearestColor(windowDC, background);
+                    *(uint*)((nint)colors + 24) = Module1.GetNearestColor(windowDC, background);
+                    *(uint*)((nint)colors + 28) = Module1.GetNearestColor(windowDC, panel);
+                    *(uint*)((nint)colors + 32) = Module1.GetNearestColor(windowDC, 6579340u);
+                    *(uint*)((nint)colors + 36) = Module1.GetNearestColor(windowDC, 8421568u);
+                    *(uint*)((nint)colors + 40) = Module1.GetNearestColor(windowDC, panel);
+                    *(uint*)((nint)colors + 44) = Module1.GetNearestColor(windowDC, 32896u);
+                    *(uint*)((nint)colors + 48) = Module1.GetNearestColor(windowDC, text);
+                    *(uint*)((nint)colors + 52) = Module1.GetNearestColor(windowDC, 8355711u);
+                    *(uint*)((nint)colors + 56) = Module1.GetNearestColor(windowDC, alternate);
+                    *(uint*)((nint)colors + 60) = Module1.GetNearestColor(windowDC, panel);
+                    *(uint*)((nint)colors + 68) = Module1.GetNearestColor(windowDC, 255u);
+                    *(uint*)((nint)colors + 64) = Module1.GetNearestColor(windowDC, text);
+                    Module1.CreateBrushes(colors);
                     break;
                 }
         }
@@ -446,113 +357,112 @@ internal partial class Module1
     /// Zeroes the colours and the brush slots at 72 to 100 without freeing the brushes. Calling it
     /// on live brushes leaks them, so go through ReleaseColors.
     /// </summary>
-    internal static unsafe void ResetColors(CHimDlgColors* a)
+    internal static unsafe void ResetColors(CHimDlgColors* colors)
     {
-        *(int*)((nint)a + 4) = 0;
-        *(int*)((nint)a + 8) = 0;
-        *(int*)((nint)a + 12) = 0;
-        *(int*)((nint)a + 16) = 0;
-        *(int*)((nint)a + 20) = 0;
-        *(int*)((nint)a + 24) = 0;
-        *(int*)((nint)a + 28) = 0;
-        *(int*)((nint)a + 32) = 0;
-        *(int*)((nint)a + 36) = 0;
-        *(int*)((nint)a + 40) = 0;
-        *(int*)((nint)a + 44) = 0;
-        *(int*)((nint)a + 48) = 0;
-        *(int*)((nint)a + 52) = 0;
-        *(int*)((nint)a + 56) = 0;
-        *(int*)((nint)a + 60) = 0;
-        *(int*)((nint)a + 68) = 0;
-        *(int*)((nint)a + 64) = 0;
-        *(int*)((nint)a + 72) = 0;
-        *(int*)((nint)a + 76) = 0;
-        *(int*)((nint)a + 80) = 0;
-        *(int*)((nint)a + 84) = 0;
-        *(int*)((nint)a + 88) = 0;
-        *(int*)((nint)a + 92) = 0;
-        *(int*)((nint)a + 96) = 0;
-        *(int*)((nint)a + 100) = 0;
+        *(int*)((nint)colors + 4) = 0;
+        *(int*)((nint)colors + 8) = 0;
+        *(int*)((nint)colors + 12) = 0;
+        *(int*)((nint)colors + 16) = 0;
+        *(int*)((nint)colors + 20) = 0;
+        *(int*)((nint)colors + 24) = 0;
+        *(int*)((nint)colors + 28) = 0;
+        *(int*)((nint)colors + 32) = 0;
+        *(int*)((nint)colors + 36) = 0;
+        *(int*)((nint)colors + 40) = 0;
+        *(int*)((nint)colors + 44) = 0;
+        *(int*)((nint)colors + 48) = 0;
+        *(int*)((nint)colors + 52) = 0;
+        *(int*)((nint)colors + 56) = 0;
+        *(int*)((nint)colors + 60) = 0;
+        *(int*)((nint)colors + 68) = 0;
+        *(int*)((nint)colors + 64) = 0;
+        *(int*)((nint)colors + 72) = 0;
+        *(int*)((nint)colors + 76) = 0;
+        *(int*)((nint)colors + 80) = 0;
+        *(int*)((nint)colors + 84) = 0;
+        *(int*)((nint)colors + 88) = 0;
+        *(int*)((nint)colors + 92) = 0;
+        *(int*)((nint)colors + 96) = 0;
+        *(int*)((nint)colors + 100) = 0;
     }
 
-    internal static unsafe void ReleaseColors(CHimDlgColors* a)
+    internal static unsafe void ReleaseColors(CHimDlgColors* colors)
     {
         // Each of the eight brush slots, 72 to 100, is deleted only if it is non-zero, so a partly
         // filled or already released set is handled.
-        if (*(int*)((nint)a + 72) != 0)
+        if (*(int*)((nint)colors + 72) != 0)
         {
-            DeleteObject((void*)(*(int*)((nint)a + 72)));
+            DeleteObject((void*)(*(int*)((nint)colors + 72)));
         }
-        if (*(int*)((nint)a + 76) != 0)
+        if (*(int*)((nint)colors + 76) != 0)
         {
-            DeleteObject((void*)(*(int*)((nint)a + 76)));
+            DeleteObject((void*)(*(int*)((nint)colors + 76)));
         }
-        if (*(int*)((nint)a + 80) != 0)
+        if (*(int*)((nint)colors + 80) != 0)
         {
-            DeleteObject((void*)(*(int*)((nint)a + 80)));
+            DeleteObject((void*)(*(int*)((nint)colors + 80)));
         }
-        if (*(int*)((nint)a + 84) != 0)
+        if (*(int*)((nint)colors + 84) != 0)
         {
-            DeleteObject((void*)(*(int*)((nint)a + 84)));
+            DeleteObject((void*)(*(int*)((nint)colors + 84)));
         }
-        if (*(int*)((nint)a + 88) != 0)
+        if (*(int*)((nint)colors + 88) != 0)
         {
-            DeleteObject((void*)(*(int*)((nint)a + 88)));
+            DeleteObject((void*)(*(int*)((nint)colors + 88)));
         }
-        if (*(int*)((nint)a + 92) != 0)
+        if (*(int*)((nint)colors + 92) != 0)
         {
-            DeleteObject((void*)(*(int*)((nint)a + 92)));
+            DeleteObject((void*)(*(int*)((nint)colors + 92)));
         }
-        if (*(int*)((nint)a + 96) != 0)
+        if (*(int*)((nint)colors + 96) != 0)
         {
-            DeleteObject((void*)(*(int*)((nint)a + 96)));
+            DeleteObject((void*)(*(int*)((nint)colors + 96)));
         }
-        if (*(int*)((nint)a + 100) != 0)
+        if (*(int*)((nint)colors + 100) != 0)
         {
-            DeleteObject((void*)(*(int*)((nint)a + 100)));
+            DeleteObject((void*)(*(int*)((nint)colors + 100)));
         }
 
         // The slots are zeroed after the deletes, so a second ReleaseColors call does not delete
         // anything twice.
-        Module1.ResetColors(a);
+        Module1.ResetColors(colors);
     }
 
     /// <summary>
     /// Each font handle is zeroed after it is deleted, so calling this again does nothing.
     /// </summary>
-    internal static unsafe void ReleaseFonts(CHimDlgFonts* a)
+    internal static unsafe void ReleaseFonts(CHimDlgFonts* fonts)
     {
-        if (*(int*)((nint)a + 4) != 0)
+        if (*(int*)((nint)fonts + 4) != 0)
         {
-            DeleteObject((void*)(*(int*)((nint)a + 4)));
-            *(int*)((nint)a + 4) = 0;
+            DeleteObject((void*)(*(int*)((nint)fonts + 4)));
+            *(int*)((nint)fonts + 4) = 0;
         }
-        if (*(int*)((nint)a + 8) != 0)
+        if (*(int*)((nint)fonts + 8) != 0)
         {
-            DeleteObject((void*)(*(int*)((nint)a + 8)));
-            *(int*)((nint)a + 8) = 0;
+            DeleteObject((void*)(*(int*)((nint)fonts + 8)));
+            *(int*)((nint)fonts + 8) = 0;
         }
-        if (*(int*)((nint)a + 12) != 0)
+        if (*(int*)((nint)fonts + 12) != 0)
         {
-            DeleteObject((void*)(*(int*)((nint)a + 12)));
-            *(int*)((nint)a + 12) = 0;
+            DeleteObject((void*)(*(int*)((nint)fonts + 12)));
+            *(int*)((nint)fonts + 12) = 0;
         }
     }
 
-    internal static unsafe void ApplyDialogItemFont(CHimDlgFonts* a, HWND__* dialog, uint itemId)
+    internal static unsafe void ApplyDialogItemFont(CHimDlgFonts* fonts, HWND__* dialog, uint itemId)
     {
         HWND__* dlgItem = GetDlgItem(dialog, (int)itemId);
         // Message 48 is WM_SETFONT, using the font at offset 8; the last argument of 1 asks the
         // control to redraw.
-        SendMessage(dlgItem, 48u, (uint)(*(int*)((nint)a + 8)), 1);
+        SendMessage(dlgItem, 48u, *(uint*)((nint)fonts + 8), 1);
         // Index -21 is GWLP_USERDATA; the value 2 is stored in the control's user data.
         SetWindowLongW(dlgItem, -21, 2);
     }
 
     internal static unsafe int GetObject(void* h, int c, void* pv)
     {
-        int result = GetObjectW(h, c, pv);
-        return result;
+        return GetObjectW(h, c, pv);
     }
 
     /// <summary>
@@ -600,82 +510,69 @@ internal partial class Module1
         return result;
     }
 
-    internal static unsafe HBRUSH__* GetListBrush(CHimDlgColors* a)
+    internal static unsafe HBRUSH__* GetListBrush(CHimDlgColors* colors)
     {
-        HBRUSH__* result = *(HBRUSH__**)((nint)a + 84);
-        return result;
+        return *(HBRUSH__**)((nint)colors + 84);
     }
 
-    internal static unsafe HBRUSH__* GetEditBrush(CHimDlgColors* a)
+    internal static unsafe HBRUSH__* GetEditBrush(CHimDlgColors* colors)
     {
-        HBRUSH__* result = *(HBRUSH__**)((nint)a + 80);
-        return result;
+        return *(HBRUSH__**)((nint)colors + 80);
     }
 
-    internal static unsafe uint GetEditTextColor(CHimDlgColors* a)
+    internal static unsafe uint GetEditTextColor(CHimDlgColors* colors)
     {
-        uint result = (uint)(*(int*)((nint)a + 64));
-        return result;
+        return *(uint*)((nint)colors + 64);
     }
 
-    internal static unsafe HBRUSH__* GetStatusBrush(CHimDlgColors* a)
+    internal static unsafe HBRUSH__* GetStatusBrush(CHimDlgColors* colors)
     {
-        HBRUSH__* result = *(HBRUSH__**)((nint)a + 100);
-        return result;
+        return *(HBRUSH__**)((nint)colors + 100);
     }
 
-    internal static unsafe HBRUSH__* GetButtonBrush(CHimDlgColors* a)
+    internal static unsafe HBRUSH__* GetButtonBrush(CHimDlgColors* colors)
     {
-        HBRUSH__* result = *(HBRUSH__**)((nint)a + 88);
-        return result;
+        return *(HBRUSH__**)((nint)colors + 88);
     }
 
-    internal static unsafe HBRUSH__* GetHighlightBrush(CHimDlgColors* a)
+    internal static unsafe HBRUSH__* GetHighlightBrush(CHimDlgColors* colors)
     {
-        HBRUSH__* result = *(HBRUSH__**)((nint)a + 92);
-        return result;
+        return *(HBRUSH__**)((nint)colors + 92);
     }
 
-    internal static unsafe uint GetBorderColor(CHimDlgColors* a)
+    internal static unsafe uint GetBorderColor(CHimDlgColors* colors)
     {
-        uint result = (uint)(*(int*)((nint)a + 16));
-        return result;
+        return *(uint*)((nint)colors + 16);
     }
 
-    internal static unsafe HBRUSH__* GetControlBrush(CHimDlgColors* a)
+    internal static unsafe HBRUSH__* GetControlBrush(CHimDlgColors* colors)
     {
-        HBRUSH__* result = *(HBRUSH__**)((nint)a + 76);
-        return result;
+        return *(HBRUSH__**)((nint)colors + 76);
     }
 
-    internal static unsafe uint GetEditBackgroundColor(CHimDlgColors* a)
+    internal static unsafe uint GetEditBackgroundColor(CHimDlgColors* colors)
     {
-        uint result = (uint)(*(int*)((nint)a + 28));
-        return result;
+        return *(uint*)((nint)colors + 28);
     }
 
-    internal static unsafe uint GetBackgroundColor(CHimDlgColors* a)
+    internal static unsafe uint GetBackgroundColor(CHimDlgColors* colors)
     {
-        uint result = (uint)(*(int*)((nint)a + 4));
-        return result;
+        return *(uint*)((nint)colors + 4);
     }
 
-    internal static unsafe uint GetTextColor(CHimDlgColors* a)
+    internal static unsafe uint GetTextColor(CHimDlgColors* colors)
     {
-        uint result = (uint)(*(int*)((nint)a + 12));
-        return result;
+        return *(uint*)((nint)colors + 12);
     }
 
-    internal static unsafe uint GetAccentColor(CHimDlgColors* a)
+    internal static unsafe uint GetAccentColor(CHimDlgColors* colors)
     {
-        uint result = (uint)(*(int*)((nint)a + 8));
-        return result;
+        return *(uint*)((nint)colors + 8);
     }
 
-    internal static unsafe HBRUSH__* GetDialogBrush(CHimDlgColors* a)
+    internal static unsafe HBRUSH__* GetDialogBrush(CHimDlgColors* colors)
     {
-        HBRUSH__* result = *(HBRUSH__**)((nint)a + 72);
-        return result;
+        return *(HBRUSH__**)((nint)colors + 72);
     }
 
     /// <summary>
@@ -821,8 +718,7 @@ internal partial class Module1
         std._Vector_val* ptr = (std._Vector_val*)vector;
         std._Vector_val* container = Module1.GetVectorStorage(ptr);
         uint* last = *(uint**)((nint)ptr + 4);
-        std._Vector_iterator* result = Module1.ConstructIterator(iterator, last, (std._Container_base0*)container);
-        return result;
+        return Module1.ConstructIterator(iterator, last, (std._Container_base0*)container);
     }
 
     /// <summary>
@@ -833,8 +729,7 @@ internal partial class Module1
         std._Vector_val* ptr = (std._Vector_val*)vector;
         std._Vector_val* container = Module1.GetVectorStorage(ptr);
         uint* first = *(uint**)ptr;
-        std._Vector_iterator* result = Module1.ConstructIterator(iterator, first, (std._Container_base0*)container);
-        return result;
+        return Module1.ConstructIterator(iterator, first, (std._Container_base0*)container);
     }
 
     internal static unsafe void VectorPushBack(std.vector_uint* vector, uint* _Val)
@@ -867,7 +762,7 @@ internal partial class Module1
     internal static unsafe std._Vector_const_iterator* InitializeIterator(std._Vector_const_iterator* iterator, uint* _Parg, std._Container_base0* _Pvector)
     {
         *(uint**)iterator = _Parg;
-        AdoptIterator((std._Iterator_base0*)iterator, (void*)_Pvector);
+        AdoptIterator((std._Iterator_base0*)iterator, _Pvector);
         return iterator;
     }
 
@@ -877,20 +772,17 @@ internal partial class Module1
 
     internal static unsafe uint* UnwrapIterator(std._Vector_iterator* _It)
     {
-        uint* ptr = Module1.IteratorUnwrapped(_It);
-        return ptr;
+        return Module1.IteratorUnwrapped(_It);
     }
 
     internal static unsafe uint* UnwrapConstIterator(std._Vector_iterator* _It)
     {
-        uint* ptr = Module1.IteratorUnwrapped(_It);
-        return ptr;
+        return Module1.IteratorUnwrapped(_It);
     }
 
     internal static unsafe std._Vector_val* GetVectorStorage(std._Vector_val* _Val)
     {
-        std._Vector_val* ptr = _Val;
-        return ptr;
+        return _Val;
     }
 
     /// <summary>
@@ -917,8 +809,7 @@ internal partial class Module1
 
     internal static unsafe uint* IteratorUnwrapped(std._Vector_iterator* iterator)
     {
-        uint* result = Module1.UnfancyPointer(*(uint**)iterator);
-        return result;
+        return Module1.UnfancyPointer(*(uint**)iterator);
     }
 
     internal static unsafe void VerifyIteratorRange(std._Vector_iterator* _First, std._Vector_iterator* _Last)
@@ -927,8 +818,7 @@ internal partial class Module1
 
     internal static unsafe uint* LoadPointer(uint** _Val)
     {
-        uint* result = *_Val;
-        return result;
+        return *_Val;
     }
 
     internal static unsafe void SeekIterator(std._Vector_iterator* _It, uint** _UIt)
@@ -938,8 +828,7 @@ internal partial class Module1
 
     internal static unsafe uint* ForwardValue(uint* _Arg)
     {
-        uint* ptr = _Arg;
-        return ptr;
+        return _Arg;
     }
 
     /// <summary>
@@ -959,8 +848,7 @@ internal partial class Module1
 
     internal static unsafe uint* UnfancyPointer(uint* _Ptr)
     {
-        uint* ptr = _Ptr;
-        return ptr;
+        return _Ptr;
     }
 
     internal static unsafe void IteratorSeekTo(std._Vector_const_iterator* iterator, uint* _It)
@@ -970,8 +858,7 @@ internal partial class Module1
 
     internal static unsafe std.allocator* VectorAllocator(std.vector_uint* vector)
     {
-        std.allocator* result = Module1.AllocatorFromPair((std._Compressed_pair*)vector);
-        return result;
+        return Module1.AllocatorFromPair((std._Compressed_pair*)vector);
     }
 
     internal static unsafe void OrphanRange(std.vector_uint* vector, uint* first, uint* last)
@@ -1033,86 +920,75 @@ internal partial class Module1
 
     internal static unsafe void DeallocateElements(std.allocator* allocator, uint* _Ptr, uint _Count)
     {
-        Deallocate((void*)_Ptr, _Count * 4u);
+        Deallocate(_Ptr, _Count * 4u);
     }
 
     internal static unsafe std.allocator* AllocatorFromPair(std._Compressed_pair* pair)
     {
-        std.allocator* ptr = (std.allocator*)pair;
-        return ptr;
+        return (std.allocator*)pair;
     }
 
     internal static unsafe std.allocator* VectorAllocatorConst(std.vector_uint* vector)
     {
-        std.allocator* result = Module1.AllocatorFromPairConst((std._Compressed_pair*)vector);
-        return result;
+        return Module1.AllocatorFromPairConst((std._Compressed_pair*)vector);
     }
 
     internal static unsafe uint VectorCapacity(std.vector_uint* vector)
     {
         std._Vector_val* ptr = (std._Vector_val*)vector;
-        uint result = (uint)(*(uint**)((nint)ptr + 8) - *(uint**)ptr);
-        return result;
+        return (uint)(*(uint**)((nint)ptr + 8) - *(uint**)ptr);
     }
 
     internal static unsafe uint AllocatorMaxSize(std.allocator* allocator)
     {
         // 1073741823 is 0x3FFFFFFF, the most 4-byte elements whose byte size still fits in 32
         // bits.
-        uint result = 1073741823u;
-        return result;
+        return 1073741823u;
     }
 
     internal static unsafe std.allocator* AllocatorFromPairConst(std._Compressed_pair* pair)
     {
-        std.allocator* ptr = (std.allocator*)pair;
-        return ptr;
+        return (std.allocator*)pair;
     }
 
     internal static unsafe bool FitsInUnsigned(uint* _Val)
     {
-        bool result = *_Val <= uint.MaxValue;
-        return result;
+        return *_Val <= uint.MaxValue;
     }
 
     internal static unsafe uint* FindTrivial(uint* _First, uint* _Last, uint _Val)
     {
-        uint* result = (uint*)__std_find_trivial_4((void*)_First, (void*)_Last, _Val);
-        return result;
+        return (uint*)__std_find_trivial_4(_First, _Last, _Val);
     }
 
     internal static unsafe uint** ForwardPointer(uint** _Arg)
     {
-        uint** ptr = _Arg;
-        return ptr;
+        return _Arg;
     }
 
     internal static unsafe void ConstructAt(uint* _Obj, uint* value)
     {
-        *(uint*)@new(4u, (void*)Module1.Voidify(_Obj)) = *Module1.ForwardValue(value);
+        *(uint*)@new(4u, Module1.Voidify(_Obj)) = *Module1.ForwardValue(value);
     }
 
     internal static unsafe uint* AllocateAtLeast(std.allocator* _Al, uint* _Count)
     {
-        uint* result = Module1.AllocateElements(_Al, *_Count);
-        return result;
+        return Module1.AllocateElements(_Al, *_Count);
     }
 
     internal static unsafe uint* UnfancyBackoutPointer(uint* _Ptr)
     {
-        uint* ptr = _Ptr;
-        return ptr;
+        return _Ptr;
     }
 
     internal static unsafe void AllocatorConstruct(std.allocator* allocator, uint* _Ptr, uint* value)
     {
-        *(uint*)@new(4u, (void*)_Ptr) = *Module1.ForwardValue(value);
+        *(uint*)@new(4u, _Ptr) = *Module1.ForwardValue(value);
     }
 
     internal static unsafe uint* GetIteratorPointer(uint** _It)
     {
-        uint* result = *_It;
-        return result;
+        return *_It;
     }
 
     internal static unsafe void DestroyRange(uint* _First, uint* _Last, std.allocator* _Al)
@@ -1121,8 +997,7 @@ internal partial class Module1
 
     internal static unsafe uint* UnfancyIteratorPointer(uint* _Ptr)
     {
-        uint* ptr = _Ptr;
-        return ptr;
+        return _Ptr;
     }
 
     /// <summary>
@@ -1132,8 +1007,7 @@ internal partial class Module1
     internal static unsafe uint* BackoutRelease(std._Uninitialized_backout* backout)
     {
         *(uint**)backout = *(uint**)((nint)backout + 4);
-        uint* result = *(uint**)((nint)backout + 4);
-        return result;
+        return *(uint**)((nint)backout + 4);
     }
 
     internal static unsafe void BackoutDestroy(std._Uninitialized_backout* backout)
@@ -1143,20 +1017,17 @@ internal partial class Module1
 
     internal static unsafe uint* AllocateElements(std.allocator* allocator, uint _Count)
     {
-        uint* result = (uint*)Allocate(GetAllocationSize(_Count));
-        return result;
+        return (uint*)Allocate(GetAllocationSize(_Count));
     }
 
     internal static unsafe uint* Voidify(uint* _Val)
     {
-        uint* ptr = _Val;
-        return ptr;
+        return _Val;
     }
 
     internal static unsafe uint* ForwardArgument(uint* _Arg)
     {
-        uint* ptr = _Arg;
-        return ptr;
+        return _Arg;
     }
 
     internal static unsafe void BackoutEmplaceBack(std._Uninitialized_backout* backout, uint* value)
@@ -1169,13 +1040,12 @@ internal partial class Module1
 
     internal static unsafe uint* ForwardBackoutValue(uint* _Arg)
     {
-        uint* ptr = _Arg;
-        return ptr;
+        return _Arg;
     }
 
     internal static unsafe void BackoutConstruct(std.allocator* allocator, uint* _Ptr, uint* value)
     {
-        *(uint*)@new(4u, (void*)_Ptr) = *Module1.ForwardBackoutValue(value);
+        *(uint*)@new(4u, _Ptr) = *Module1.ForwardBackoutValue(value);
     }
 
     /// <summary>
@@ -1207,8 +1077,7 @@ internal partial class Module1
     /// </summary>
     internal static unsafe void* @new(uint size, void* _Where, j.__clr_placement_new_t tag = default)
     {
-        void* result = _Where;
-        return result;
+        return _Where;
     }
 
     internal static unsafe void DestroyContactRange(std.vector_contact* contacts, CCommonContactElement* first, CCommonContactElement* last)
