@@ -149,4 +149,32 @@ Public Class ContactTests
                                   {a.@type, a.@start, a.@end, a.@regarding, a.@alarm, a.@lead, a.Element("member").@id})
                  End Sub)
     End Sub
+
+    <Fact>
+    Public Sub UNSR_UpdatesASecondaryOfTheNominatedContact()
+        Host.Run(Sub(h)
+                     h.Command("UNSR", "TheirGUID.dat", Host.Bob, "SecondaryContactID.dat", Host.BethSecondary, "UpdateTheseFields.txt", "Phone=0113 555 0999")
+                     Assert.Equal("0113 555 0999", h.Value(Host.BethSecondary, "Phone"))
+                 End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ANCR_CreatesAndSavesTheContact()
+        Host.Run(Sub(h)
+                     h.Command("ANCR", "MiddleWareSendData.txt", "Contact=Eve Stone|Credit Limit=300")
+                     Dim id = h.Output("TheirGUID.dat")(0)
+                     Assert.Equal({"Eve Stone", "300"}, {h.Value(id, "Contact"), h.Value(id, "Credit Limit")})
+                 End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub AANC_WithoutStart_StartsNowAndEndsMinutesLater()
+        Host.Run(Sub(h)
+                     Dim before = Date.Now.AddSeconds(-1)
+                     h.Command("AANC", "TheirGUID.dat", Host.Bob, "AddActivity.txt", "ACTIVITYTYPE=2|MINUTES=30|REGARDING=Call back today")
+                     Dim a = h.Records("activity").Single(), start = Date.Parse(a.@start)
+                     Assert.InRange(start, before, Date.Now)
+                     Assert.Equal(start.AddMinutes(30), Date.Parse(a.@end))
+                 End Sub)
+    End Sub
 End Class

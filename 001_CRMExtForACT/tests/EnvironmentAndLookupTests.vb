@@ -78,4 +78,15 @@ Public Class EnvironmentAndLookupTests
                      Assert.Equal({Host.Harbour}, h.Output("AccountID.DAT"))
                  End Sub)
     End Sub
+
+    <Fact>
+    Public Sub EXCC_AfterMYID_NominatesTheCurrentContact()
+        Host.Run(Sub(h)
+                     h.Command("CPOP", "TheirGUID.dat", Host.Bob)
+                     h.Command("MYID")
+                     h.Command("EXCC")
+                     h.Command("EFNC", "ExportTheseContactFields.txt", "Contact")
+                     Assert.Equal("Bob Carter" & vbTab, h.Output("ContactExport.txt")(1))
+                 End Sub)
+    End Sub
 End Class

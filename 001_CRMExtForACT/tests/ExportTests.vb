@@ -65,4 +65,20 @@ Public Class ExportTests
                      Assert.DoesNotContain("Secondary Phone", h.Output("ContactFields.txt"))
                  End Sub)
     End Sub
+
+    <Fact>
+    Public Sub GetCurrentSalesOpportunityList_WritesRowsInHeaderOrderAndTheirProducts()
+        Host.Run(Sub(h)
+                     h.Plugin.GetCurrentSalesOpportunityList()
+                     Dim lines = h.Output("CurrentOpportunities.txt")
+                     Dim header = lines(0).Split(vbTab(0)), row = lines(1).Split(vbTab(0))
+                     Assert.Equal(header.Length, row.Length)
+                     Dim cell = Function(name As String) row(Array.IndexOf(header, name))
+                     Assert.Equal({"Spanners 2027", "280", "140", "100", "Harbour Tools Ltd", "Referral", "North", "Key account", "Annual order"},
+                                  {"Name", "Amount", "WeightedTotal", "GrossMargin", "Associates", "Source", "User1", "User2", "Details"}.Select(cell))
+                     Dim products = h.Output("CurrentProductsOrServices.txt")
+                     Assert.Equal(3, products.Length)
+                     Assert.Equal(row(0) & vbTab & "f0000000-0000-0000-0000-000000000001" & vbTab & "Spanner set" & vbTab & "SP-10" & vbTab & "10" & vbTab & "12" & vbTab & "20" & vbTab & "18" & vbTab & "10" & vbTab, products(1))
+                 End Sub)
+    End Sub
 End Class
